@@ -1,0 +1,939 @@
+Imports System.IO
+Imports System.ServiceProcess
+Imports IWshRuntimeLibrary
+Partial Public Class Form2
+    Inherits System.Windows.Forms.Form
+
+    ''' <summary>
+    ''' Turns the content filter on (RadioButton1) or off (RadioButton2) for the user selected in
+    ''' ListBox1. All "lists\" paths are relative, so they resolve against the process's current
+    ''' directory. Per-user state is kept as empty marker files named by the user name plus a
+    ''' suffix, such as "contenton", "contentoff" or a category number.
+    ''' </summary>
+    Private Sub Button6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button6.Click
+        ' A user with the "allsiteson" marker is in White List Only mode. The handler stops here
+        ' for either radio button, before any browser check or file change.
+        Dim alskdjlkjdsa As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "allsiteson")
+        If alskdjlkjdsa Then
+            MsgBox(ListBox1.SelectedItem & "'s 'White List Only' option is on. Content Filtering is not needed.")
+            Exit Sub
+        End If
+        ' cftemp flags that a browser was found running. Clearing it first makes each click start
+        ' unflagged, so a flag left by an earlier refusal does not block this run.
+        Dim alskdlkalskdj2 As Boolean = File.Exists("lists\cftemp")
+        If alskdlkalskdj2 Then
+            File.Delete("lists\cftemp")
+        End If
+        'browser code start
+
+        Dim str1 As String = "firefox"
+        Dim str2 As String = "iexplore"
+        Dim str3 As String = "chrome"
+        Dim str4 As String = "Safari"
+        ' Process.GetProcesses lists processes from every session, so a browser left open by
+        ' another logged-in user also blocks the change, as the message says. ProcessName never
+        ' includes ".exe", which is why the bare names are compared. This check runs before any
+        ' write because Firefox saves its preferences back to prefs.js and could undo the edits
+        ' below.
+        For Each pr As Process In Process.GetProcesses
+            If (pr.ProcessName = str1) Or (pr.ProcessName = str2) Or (pr.ProcessName = str3) Or (pr.ProcessName = str4) Then
+                MsgBox("Please CLOSE your internet browser before applying the Content Filter and then reapply the Content Filter. The browser may take a few moments to unload even after you close the browser. This error may also occurr if another user is logged in with a web browser still open.")
+                If File.Exists("lists\cftemp") = False Then
+                    Dim ssw As StreamWriter
+                    ' The flag stays in place after this exit. The cftemp checks further down skip
+                    ' both the on and off branches while it exists.
+                    ssw = File.CreateText("lists\cftemp")
+                    ssw.Close()
+                End If
+                ' Leaves on the first matching process. Nothing has been written for the user yet,
+                ' so a refused run changes no marker, preference or shortcut.
+                Exit Sub
+            End If
+
+        Next pr
+
+        'browser code end
+        Dim asdbkjadlkjsdl As Boolean = File.Exists("lists\cftemp")
+        If asdbkjadlkjsdl Then
+        Else
+            If RadioButton1.Checked = True Then
+                ' SelectedItem is an Object and is Nothing when nothing is selected. Visual
+                ' Basic's late-bound comparison treats Nothing as an empty string, so this test
+                ' catches no selection as well as an empty entry.
+                Dim aasllkjlkjl As Boolean = (ListBox1.SelectedItem = "")
+                If aasllkjlkjl Then
+                    MsgBox("Please select a user name.")
+                Else
+                    ' An empty category set is refused here, which guarantees that exactly one of
+                    ' the fifteen combination blocks below matches.
+                    Dim alskdkjasdkljasdl As Boolean = ((CheckBox1.Checked = False) And (CheckBox2.Checked = False) And (CheckBox3.Checked = False) And (CheckBox4.Checked = False))
+                    If alskdkjasdkljasdl Then
+                        MsgBox("You must check at least one category to apply the Content Filter.")
+                    Else
+
+                        'all set
+                        Dim sw2 As StreamWriter
+                        ' Append mode creates an empty proxy file for the user when none exists
+                        ' and leaves an existing one untouched. The category blocks below copy a
+                        ' template only over an existing file, so this line is what lets that copy
+                        ' happen on a user's first run.
+                        sw2 = New StreamWriter("lists\" & ListBox1.SelectedItem & "proxy", True)
+                        sw2.Close()
+                        Dim alsdkjlkajsdlkj As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "unload")
+                        If alsdkjlkajsdlkj Then
+                            File.Delete("lists\" & ListBox1.SelectedItem & "unload")
+                        End If
+                        ' Swaps the "contentoff" marker for "contenton". Appending empty text
+                        ' creates the marker when it is missing and leaves it unchanged when it
+                        ' exists. The repeat below is therefore harmless, and the user always ends
+                        ' with "contenton".
+                        Dim asklkjadws As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "contentoff")
+                        If asklkjadws Then
+                            File.Delete("lists\" & ListBox1.SelectedItem & "contentoff")
+                            File.AppendAllText("lists\" & ListBox1.SelectedItem & "contenton", "")
+                        End If
+                        File.AppendAllText("lists\" & ListBox1.SelectedItem & "contenton", "")
+                        'begin function
+                        Dim oqweiopq3 As Boolean = Directory.Exists("C:\Documents and Settings\" & ListBox1.SelectedItem & "\Application Data\Mozilla\Firefox\Profiles\")
+                        ' Only the profile root under "Documents and Settings" is searched. A
+                        ' Firefox profile stored anywhere else gets no proxy settings.
+                        If oqweiopq3 Then
+                            ' Every top-level folder under Profiles is treated as a profile. A
+                            ' folder without prefs.js gets a new one holding only these two lines,
+                            ' because the writer opens in append mode.
+                            Dim subdirectoryEntries As String() = Directory.GetDirectories("C:\Documents and Settings\" & ListBox1.SelectedItem & "\Application Data\Mozilla\Firefox\Profiles\", "*.*", _
+                                             SearchOption.TopDirectoryOnly)
+                            Dim subdirectory As String
+                            For Each subdirectory In subdirectoryEntries
+                                Dim sw As New StreamWriter("" & subdirectory & "\" & "prefs.js", True)
+                                Dim qwoeiqwo2 As String = """"
+                                ' These two lines must match, character for character, the strings
+                                ' the off branch compares against, because removal there matches
+                                ' whole lines exactly. Because the writer appends, repeated runs
+                                ' add duplicate copies, and the off branch drops every copy.
+                                ' network.proxy.type 2 makes Firefox use the auto-config URL on
+                                ' the line above. That URL is a fixed file under
+                                ' system32\drivers\etc, not the per-user proxy file under lists.
+                                sw.WriteLine("user_pref(" & qwoeiqwo2 & "network.proxy.autoconfig_url" & qwoeiqwo2 & ", " & qwoeiqwo2 & "file:///C:/Windows/system32/drivers/etc/proxy" & qwoeiqwo2 & ");")
+                                sw.WriteLine("user_pref(" & qwoeiqwo2 & "network.proxy.type" & qwoeiqwo2 & ", 2);")
+                                sw.Close()
+                            Next
+
+                        End If
+                        'end function 
+                        '/////////////////////////////////////chrome//////////////////////////////////////////////// 
+                        Dim possdjsadhkasdkhaasd As Boolean = File.Exists("c:\documents and settings\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk") And (Not (Directory.Exists("c:\users\public")))
+
+                        If possdjsadhkasdkhaasd Then
+                            ' Deleting first means the saved shortcut carries only the target,
+                            ' arguments and icon set here. Any other settings the old shortcut
+                            ' held are gone.
+                            File.Delete("c:\documents and settings\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
+
+                            Dim wsh As New WshShell
+                            Dim wst As WshShortcut
+                            wst = wsh.CreateShortcut("c:\documents and settings\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
+                            wst.TargetPath = "C:\Documents and Settings\" & ListBox1.SelectedItem & "\Local Settings\Application Data\Google\Chrome\Application\chrome.exe"
+                            ' The off branch rebuilds the same four shortcuts with no arguments.
+                            ' The target path assumes a per-user Chrome install under the user's
+                            ' local application data.
+                            wst.Arguments = "--v8-proxy-resolver"
+                            wst.IconLocation = "C:\Documents and Settings\" & ListBox1.SelectedItem & "\Local Settings\Application Data\Google\Chrome\Application\chrome.exe"
+                            wst.Save()
+                        End If
+                        Dim siodjasdij1 As Boolean = File.Exists("c:\documents and settings\" & ListBox1.SelectedItem & "\Start Menu\Programs\Google Chrome\Google Chrome.lnk") And (Not (Directory.Exists("c:\users\public")))
+
+                        If siodjasdij1 Then
+                            File.Delete("c:\documents and settings\" & ListBox1.SelectedItem & "\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
+
+                            Dim wsh As New WshShell
+                            Dim wst As WshShortcut
+                            wst = wsh.CreateShortcut("c:\documents and settings\" & ListBox1.SelectedItem & "\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
+                            wst.TargetPath = "C:\Documents and Settings\" & ListBox1.SelectedItem & "\Local Settings\Application Data\Google\Chrome\Application\chrome.exe"
+                            wst.Arguments = "--v8-proxy-resolver"
+                            wst.IconLocation = "C:\Documents and Settings\" & ListBox1.SelectedItem & "\Local Settings\Application Data\Google\Chrome\Application\chrome.exe"
+                            wst.Save()
+                        End If
+
+                        '//////////////////////////////////////////////////////////////////////////////////////////////////
+                        Dim odishaosidfhj1 As Boolean = File.Exists("c:\users\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
+
+                        If odishaosidfhj1 Then
+                            File.Delete("c:\users\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
+
+                            Dim wsh As New WshShell
+                            Dim wst As WshShortcut
+                            wst = wsh.CreateShortcut("c:\users\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
+                            wst.TargetPath = "C:\users\" & ListBox1.SelectedItem & "\AppData\Local\Google\Chrome\Application\chrome.exe"
+                            wst.Arguments = "--v8-proxy-resolver"
+                            wst.IconLocation = "C:\users\" & ListBox1.SelectedItem & "\AppData\Local\Google\Chrome\Application\chrome.exe"
+                            wst.Save()
+                        End If
+
+                        '////////////////////////////////////////////////////////////////////////////////////////////
+                        Dim sfhsdiofhsif As Boolean = File.Exists("c:\users\" & ListBox1.SelectedItem & "\AppData\Roaming\Microsoft\Windows\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
+
+                        If sfhsdiofhsif = True Then
+                            File.Delete("c:\users\" & ListBox1.SelectedItem & "\AppData\Roaming\Microsoft\Windows\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
+
+                            Dim wsh As New WshShell
+                            Dim wst As WshShortcut
+                            wst = wsh.CreateShortcut("c:\users\" & ListBox1.SelectedItem & "\AppData\Roaming\Microsoft\Windows\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
+                            wst.TargetPath = "C:\users\" & ListBox1.SelectedItem & "\AppData\Local\Google\Chrome\Application\chrome.exe"
+                            wst.Arguments = "--v8-proxy-resolver"
+                            wst.IconLocation = "C:\users\" & ListBox1.SelectedItem & "\AppData\Local\Google\Chrome\Application\chrome.exe"
+                            wst.Save()
+                        End If
+
+
+                        Form25.Show()
+                        Form25.Label1.Text = "Internet Filter turned on for user: " & ListBox1.SelectedItem & ". DO NOT OPEN YOUR BROWSER FOR 20 SECONDS! HIT OKAY FOR CHANGES TO BE MADE!"
+                        Label20.Text = "Content filtering is ON for " & ListBox1.SelectedItem
+                        '''''delete categories
+                        Dim lkjadslkj0 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "0")
+                        ' Clears any category marker left from a previous run, so only the one
+                        ' created below remains. There is no marker 12; the numbers in use are 0
+                        ' to 11 and 13 to 15.
+                        If lkjadslkj0 Then
+                            File.Delete("lists\" & ListBox1.SelectedItem & "0")
+                        End If
+                        Dim lkjadslkj1 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "1")
+                        If lkjadslkj1 Then
+                            File.Delete("lists\" & ListBox1.SelectedItem & "1")
+                        End If
+                        Dim lkjadslkj2 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "2")
+                        If lkjadslkj2 Then
+                            File.Delete("lists\" & ListBox1.SelectedItem & "2")
+                        End If
+                        Dim lkjadslkj3 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "3")
+                        If lkjadslkj3 Then
+                            File.Delete("lists\" & ListBox1.SelectedItem & "3")
+                        End If
+                        Dim lkjadslkj4 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "4")
+                        If lkjadslkj4 Then
+                            File.Delete("lists\" & ListBox1.SelectedItem & "4")
+                        End If
+                        Dim lkjadslkj5 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "5")
+                        If lkjadslkj5 Then
+                            File.Delete("lists\" & ListBox1.SelectedItem & "5")
+                        End If
+                        Dim lkjadslkj6 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "6")
+                        If lkjadslkj6 Then
+                            File.Delete("lists\" & ListBox1.SelectedItem & "6")
+                        End If
+                        Dim lkjadslkj7 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "7")
+                        If lkjadslkj7 Then
+                            File.Delete("lists\" & ListBox1.SelectedItem & "7")
+                        End If
+                        Dim lkjadslkj8 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "8")
+                        If lkjadslkj8 Then
+                            File.Delete("lists\" & ListBox1.SelectedItem & "8")
+                        End If
+                        Dim lkjadslkj9 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "9")
+                        If lkjadslkj9 Then
+                            File.Delete("lists\" & ListBox1.SelectedItem & "9")
+                        End If
+                        Dim lkjadslkj10 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "10")
+                        If lkjadslkj10 Then
+                            File.Delete("lists\" & ListBox1.SelectedItem & "10")
+                        End If
+                        Dim lkjadslkj11 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "11")
+                        If lkjadslkj11 Then
+                            File.Delete("lists\" & ListBox1.SelectedItem & "11")
+                        End If
+                        Dim lkjadslkj13 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "13")
+                        If lkjadslkj13 Then
+                            File.Delete("lists\" & ListBox1.SelectedItem & "13")
+                        End If
+                        Dim lkjadslkj14 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "14")
+                        If lkjadslkj14 Then
+                            File.Delete("lists\" & ListBox1.SelectedItem & "14")
+                        End If
+                        Dim lkjadslkj15 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "15")
+                        If lkjadslkj15 Then
+                            File.Delete("lists\" & ListBox1.SelectedItem & "15")
+                        End If
+                        '''''delete categories end
+                        '1111111111111111111111111111111111//////////////////////////
+                        Dim alksjdlaksjnndsalknka11243 As Boolean = (CheckBox1.Checked And (CheckBox2.Checked And (CheckBox3.Checked And CheckBox4.Checked)))
+                        If alksjdlaksjnndsalknka11243 Then
+                            Dim dsfasf7 As StreamWriter
+                            dsfasf7 = File.CreateText("lists\" & ListBox1.SelectedItem & "0")
+                            dsfasf7.Close()
+                            Dim dasdasd1 As String = ListBox1.SelectedItem
+                            ' This holds because the file was created above, so the user's proxy
+                            ' file is replaced with a fresh template copy before any site is
+                            ' merged in. The delete comes first because File.Copy without
+                            ' overwrite fails when the target exists.
+                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
+                            If lksjdkajxe Then
+                                File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
+
+                                File.Copy("lists\proxy", "lists\" & ListBox1.SelectedItem & "proxy")
+                            End If
+                            ' The user's "sites" list must exist, or StreamReader throws after the
+                            ' marker and template copy are already in place. An empty list leaves
+                            ' the template unchanged.
+                            Dim c1 As StreamReader = New StreamReader("Lists\" & dasdasd1 & "sites")
+
+                            Do While c1.Peek <> -1
+                                Dim fssywe As String = c1.ReadLine()
+
+                                ' The whole proxy file is read and rewritten once per site line.
+                                ' After every pass the file on disk already holds all sites merged
+                                ' so far.
+                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & dasdasd1 & "proxy")
+                                ' Collapsing CRLF to LF before the split makes each line break
+                                ' give exactly one array element. Splitting on CR as well also
+                                ' breaks the text at any lone CR.
+                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+
+                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                arr(164) = vbCrLf
+                                ' Each site line goes between double quotes verbatim. A line
+                                ' containing a quote or backslash changes the generated script,
+                                ' not just the string.
+                                arr(165) = "GoodDomains[i++] = " & Chr(34) & fssywe & Chr(34) & ";"
+                                File.WriteAllText("lists\" & dasdasd1 & "proxy", String.Join(vbCrLf, arr))
+                            Loop
+                            c1.Close()
+
+                        End If
+                        '2///////////////////////////////////////////////////////
+                        Dim alksjdlaksjnndsalknka112432 As Boolean = ((CheckBox1.Checked) And ((CheckBox2.Checked = False) And ((CheckBox3.Checked = False) And (CheckBox4.Checked = False))))
+                        If alksjdlaksjnndsalknka112432 Then
+                            Dim dsfasf7 As StreamWriter
+                            dsfasf7 = File.CreateText("lists\" & ListBox1.SelectedItem & "1")
+                            dsfasf7.Close()
+                            Dim dasdasd1 As String = ListBox1.SelectedItem
+                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
+                            If lksjdkajxe Then
+                                File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
+
+                                File.Copy("lists\proxy1", "lists\" & ListBox1.SelectedItem & "proxy")
+                            End If
+                            Dim c1 As StreamReader = New StreamReader("Lists\" & dasdasd1 & "sites")
+
+                            Do While c1.Peek <> -1
+                                Dim fssywe As String = c1.ReadLine()
+
+                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & dasdasd1 & "proxy")
+                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+
+                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                arr(164) = vbCrLf
+                                arr(165) = "GoodDomains[i++] = " & Chr(34) & fssywe & Chr(34) & ";"
+                                File.WriteAllText("lists\" & dasdasd1 & "proxy", String.Join(vbCrLf, arr))
+                            Loop
+                            c1.Close()
+
+                        End If
+                        '3//////////////////////////////////////////////////////////////////////////////////
+                        Dim lkljskdjslkajsd2 As Boolean = ((CheckBox1.Checked) And ((CheckBox2.Checked) And ((CheckBox3.Checked = False) And (CheckBox4.Checked = False))))
+                        If lkljskdjslkajsd2 Then
+                            Dim dsfasf8 As StreamWriter
+                            dsfasf8 = File.CreateText("lists\" & ListBox1.SelectedItem & "2")
+                            dsfasf8.Close()
+                            Dim dssacaxzxz As String = ListBox1.SelectedItem
+                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
+                            If lksjdkajxe Then
+                                File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
+
+                                File.Copy("lists\proxy2", "lists\" & ListBox1.SelectedItem & "proxy")
+                            End If
+                            Dim d4 As StreamReader = New StreamReader("Lists\" & dssacaxzxz & "sites")
+
+                            Do While d4.Peek <> -1
+                                Dim xzcxzc As String = d4.ReadLine()
+
+                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & dssacaxzxz & "proxy")
+                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+
+                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                arr(164) = vbCrLf
+                                arr(165) = "GoodDomains[i++] = " & Chr(34) & xzcxzc & Chr(34) & ";"
+                                File.WriteAllText("lists\" & dssacaxzxz & "proxy", String.Join(vbCrLf, arr))
+                            Loop
+                            d4.Close()
+                        End If
+                        '4/////////////////////////////////////////////////////////////////////////////////
+
+
+                        Dim llk9sdfsdf As Boolean = ((CheckBox1.Checked) And ((CheckBox2.Checked) And ((CheckBox3.Checked) And (CheckBox4.Checked = False))))
+                        If llk9sdfsdf = True Then
+                            Dim dsfasf9 As StreamWriter
+                            dsfasf9 = File.CreateText("lists\" & ListBox1.SelectedItem & "3")
+                            dsfasf9.Close()
+                            Dim xz23xz As String = ListBox1.SelectedItem
+                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
+                            If lksjdkajxe Then
+                                File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
+
+                                File.Copy("lists\proxy3", "lists\" & ListBox1.SelectedItem & "proxy")
+                            End If
+                            Dim vsd As StreamReader = New StreamReader("Lists\" & xz23xz & "sites")
+
+                            Do While vsd.Peek <> -1
+                                Dim dg As String = vsd.ReadLine()
+
+                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & xz23xz & "proxy")
+                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+
+                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                arr(164) = vbCrLf
+                                arr(165) = "GoodDomains[i++] = " & Chr(34) & dg & Chr(34) & ";"
+                                File.WriteAllText("lists\" & xz23xz & "proxy", String.Join(vbCrLf, arr))
+                            Loop
+                            vsd.Close()
+                        End If
+                        '5//////////////////////////////////////////////////////////////////////////////////////////////
+
+                        Dim sklaj3 As Boolean = ((CheckBox1.Checked) And (((CheckBox2.Checked = False) And (CheckBox3.Checked) And (CheckBox4.Checked = False))))
+                        If sklaj3 Then
+                            Dim dsfasf10 As StreamWriter
+                            dsfasf10 = File.CreateText("lists\" & ListBox1.SelectedItem & "4")
+                            dsfasf10.Close()
+                            Dim zz234 As String = ListBox1.SelectedItem
+                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
+                            If lksjdkajxe Then
+                                File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
+
+                                File.Copy("lists\proxy4", "lists\" & ListBox1.SelectedItem & "proxy")
+                            End If
+                            Dim ze As StreamReader = New StreamReader("Lists\" & zz234 & "sites")
+
+                            Do While ze.Peek <> -1
+                                Dim zlssf As String = ze.ReadLine()
+
+                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & zz234 & "proxy")
+                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+
+                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                arr(164) = vbCrLf
+                                arr(165) = "GoodDomains[i++] = " & Chr(34) & zlssf & Chr(34) & ";"
+                                File.WriteAllText("lists\" & zz234 & "proxy", String.Join(vbCrLf, arr))
+                            Loop
+                            ze.Close()
+                        End If
+                        '6//////////////////////////////////////////////////////////////////////////
+                        Dim abc4 As Boolean = ((CheckBox1.Checked) And ((CheckBox2.Checked = False) And ((CheckBox3.Checked = False) And (CheckBox4.Checked))))
+                        If abc4 Then
+                            Dim dsfasf11 As StreamWriter
+                            dsfasf11 = File.CreateText("lists\" & ListBox1.SelectedItem & "5")
+                            dsfasf11.Close()
+                            Dim x23eee As String = ListBox1.SelectedItem
+                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
+                            If lksjdkajxe Then
+                                File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
+
+                                File.Copy("lists\proxy5", "lists\" & ListBox1.SelectedItem & "proxy")
+                            End If
+                            Dim zxczzxc As StreamReader = New StreamReader("Lists\" & x23eee & "sites")
+
+                            Do While zxczzxc.Peek <> -1
+                                Dim feqqe As String = zxczzxc.ReadLine()
+
+                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & x23eee & "proxy")
+                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+
+                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                arr(164) = vbCrLf
+                                arr(165) = "GoodDomains[i++] = " & Chr(34) & feqqe & Chr(34) & ";"
+                                File.WriteAllText("lists\" & x23eee & "proxy", String.Join(vbCrLf, arr))
+                            Loop
+                            zxczzxc.Close()
+
+                        End If
+                        '7/////////////////////////////////////////////////////////////////////////////
+                        Dim xxx4 As Boolean = ((CheckBox1.Checked = False) And ((CheckBox2.Checked) And ((CheckBox3.Checked = False) And (CheckBox4.Checked = False))))
+                        If xxx4 Then
+                            Dim dsfasf12 As StreamWriter
+                            dsfasf12 = File.CreateText("lists\" & ListBox1.SelectedItem & "6")
+                            dsfasf12.Close()
+                            Dim eeeee As String = ListBox1.SelectedItem
+                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
+                            If lksjdkajxe Then
+                                File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
+
+                                File.Copy("lists\proxy6", "lists\" & ListBox1.SelectedItem & "proxy")
+                            End If
+                            Dim zzzzz As StreamReader = New StreamReader("Lists\" & eeeee & "sites")
+
+                            Do While zzzzz.Peek <> -1
+                                Dim zzzz1 As String = zzzzz.ReadLine()
+
+                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & eeeee & "proxy")
+                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+
+                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                arr(164) = vbCrLf
+                                arr(165) = "GoodDomains[i++] = " & Chr(34) & zzzz1 & Chr(34) & ";"
+                                File.WriteAllText("lists\" & eeeee & "proxy", String.Join(vbCrLf, arr))
+                            Loop
+                            zzzzz.Close()
+
+                        End If
+                        '8///////////////////////////////////////////////////////////////////////////////////////
+                        Dim zzzz12 As Boolean = ((CheckBox1.Checked = False) And ((CheckBox2.Checked) And ((CheckBox3.Checked) And (CheckBox4.Checked = False))))
+                        If zzzz12 Then
+                            Dim dsfasf13844 As StreamWriter
+                            dsfasf13844 = File.CreateText("lists\" & ListBox1.SelectedItem & "7")
+                            dsfasf13844.Close()
+                            Dim zazakz As String = ListBox1.SelectedItem
+                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
+                            If lksjdkajxe Then
+                                File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
+
+                                File.Copy("lists\proxy7", "lists\" & ListBox1.SelectedItem & "proxy")
+                            End If
+                            Dim zxczxc As StreamReader = New StreamReader("Lists\" & zazakz & "sites")
+
+                            Do While zxczxc.Peek <> -1
+                                Dim zxc11 As String = zxczxc.ReadLine()
+
+                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & zazakz & "proxy")
+                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+
+                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                arr(164) = vbCrLf
+                                arr(165) = "GoodDomains[i++] = " & Chr(34) & zxc11 & Chr(34) & ";"
+                                File.WriteAllText("lists\" & zazakz & "proxy", String.Join(vbCrLf, arr))
+                            Loop
+                            zxczxc.Close()
+                        End If
+                        '9////////////////////////////////////////////////////////////////////////////
+                        Dim s23w9 As Boolean = ((CheckBox1.Checked = False) And ((CheckBox2.Checked) And ((CheckBox3.Checked = False) And (CheckBox4.Checked))))
+                        If s23w9 Then
+                            Dim dsfasf13848 As StreamWriter
+                            dsfasf13848 = File.CreateText("lists\" & ListBox1.SelectedItem & "8")
+                            dsfasf13848.Close()
+                            Dim c23zxc As String = ListBox1.SelectedItem
+                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
+                            If lksjdkajxe Then
+                                File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
+
+                                File.Copy("lists\proxy8", "lists\" & ListBox1.SelectedItem & "proxy")
+                            End If
+                            Dim xzwwsad As StreamReader = New StreamReader("Lists\" & c23zxc & "sites")
+
+                            Do While xzwwsad.Peek <> -1
+                                Dim zzzz111 As String = xzwwsad.ReadLine()
+
+                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & c23zxc & "proxy")
+                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+
+                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                arr(164) = vbCrLf
+                                arr(165) = "GoodDomains[i++] = " & Chr(34) & zzzz111 & Chr(34) & ";"
+                                File.WriteAllText("lists\" & c23zxc & "proxy", String.Join(vbCrLf, arr))
+                            Loop
+                            xzwwsad.Close()
+
+                        End If
+                        'a////////////////////////////////////////////////
+                        Dim sd328 As Boolean = ((CheckBox1.Checked = False) And ((CheckBox2.Checked = False) And ((CheckBox3.Checked) And (CheckBox4.Checked = False))))
+                        If sd328 Then
+                            Dim dsfasf138 As StreamWriter
+                            dsfasf138 = File.CreateText("lists\" & ListBox1.SelectedItem & "9")
+                            dsfasf138.Close()
+                            Dim shygy As String = ListBox1.SelectedItem
+                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
+                            If lksjdkajxe Then
+                                File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
+
+                                File.Copy("lists\proxy9", "lists\" & ListBox1.SelectedItem & "proxy")
+                            End If
+                            Dim poooy As StreamReader = New StreamReader("Lists\" & shygy & "sites")
+
+                            Do While poooy.Peek <> -1
+                                Dim xbhgy As String = poooy.ReadLine()
+
+                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & shygy & "proxy")
+                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+
+                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                arr(164) = vbCrLf
+                                arr(165) = "GoodDomains[i++] = " & Chr(34) & xbhgy & Chr(34) & ";"
+                                File.WriteAllText("lists\" & shygy & "proxy", String.Join(vbCrLf, arr))
+                            Loop
+                            poooy.Close()
+
+                        End If
+                        'b////////////////////////////////////////////////////////////////////////////////
+                        Dim sd328ff8 As Boolean = ((CheckBox1.Checked = False) And ((CheckBox2.Checked = False) And ((CheckBox3.Checked) And (CheckBox4.Checked))))
+                        If sd328ff8 Then
+                            Dim dsfasf13fh8 As StreamWriter
+                            dsfasf13fh8 = File.CreateText("lists\" & ListBox1.SelectedItem & "10")
+                            dsfasf13fh8.Close()
+                            Dim shygldjhy As String = ListBox1.SelectedItem
+                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
+                            If lksjdkajxe Then
+                                File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
+
+                                File.Copy("lists\proxy10", "lists\" & ListBox1.SelectedItem & "proxy")
+                            End If
+                            Dim dlgfjhk As StreamReader = New StreamReader("Lists\" & shygldjhy & "sites")
+
+                            Do While dlgfjhk.Peek <> -1
+                                Dim dfsgjh As String = dlgfjhk.ReadLine()
+
+                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & shygldjhy & "proxy")
+                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+
+                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                arr(164) = vbCrLf
+                                arr(165) = "GoodDomains[i++] = " & Chr(34) & dfsgjh & Chr(34) & ";"
+                                File.WriteAllText("lists\" & shygldjhy & "proxy", String.Join(vbCrLf, arr))
+                            Loop
+                            dlgfjhk.Close()
+
+                        End If
+                        'c/////////////////////////////////////////////////////////////////////////
+                        Dim sd328gg As Boolean = ((CheckBox1.Checked = False) And ((CheckBox2.Checked = False) And ((CheckBox3.Checked = False) And (CheckBox4.Checked))))
+                        If sd328gg Then
+                            Dim dsfasf13yt As StreamWriter
+                            dsfasf13yt = File.CreateText("lists\" & ListBox1.SelectedItem & "11")
+                            dsfasf13yt.Close()
+                            Dim wewe As String = ListBox1.SelectedItem
+                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
+                            If lksjdkajxe Then
+                                File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
+
+                                File.Copy("lists\proxy11", "lists\" & ListBox1.SelectedItem & "proxy")
+                            End If
+                            Dim jkjk As StreamReader = New StreamReader("Lists\" & wewe & "sites")
+
+                            Do While jkjk.Peek <> -1
+                                Dim ghgg As String = jkjk.ReadLine()
+
+                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & wewe & "proxy")
+                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+
+                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                arr(164) = vbCrLf
+                                arr(165) = "GoodDomains[i++] = " & Chr(34) & ghgg & Chr(34) & ";"
+                                File.WriteAllText("lists\" & wewe & "proxy", String.Join(vbCrLf, arr))
+                            Loop
+                            jkjk.Close()
+
+                        End If
+                        '13/////////////////////////////////////////////////////////////////////////////////////////////////
+                        Dim fug3 As Boolean = (CheckBox1.Checked And (CheckBox2.Checked And ((CheckBox3.Checked = False) And (CheckBox4.Checked))))
+                        If fug3 Then
+                            Dim dsfasf1323414 As StreamWriter
+                            dsfasf1323414 = File.CreateText("lists\" & ListBox1.SelectedItem & "13")
+                            dsfasf1323414.Close()
+                            Dim zxzx As String = ListBox1.SelectedItem
+                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
+                            If lksjdkajxe Then
+                                File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
+
+                                File.Copy("lists\proxy13", "lists\" & ListBox1.SelectedItem & "proxy")
+                            End If
+                            Dim asdasd1 As StreamReader = New StreamReader("Lists\" & zxzx & "sites")
+
+                            Do While asdasd1.Peek <> -1
+                                Dim asddd1 As String = asdasd1.ReadLine()
+
+                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & zxzx & "proxy")
+                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+
+                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                arr(164) = vbCrLf
+                                arr(165) = "GoodDomains[i++] = " & Chr(34) & asddd1 & Chr(34) & ";"
+                                File.WriteAllText("lists\" & zxzx & "proxy", String.Join(vbCrLf, arr))
+                            Loop
+                            asdasd1.Close()
+
+                        End If
+
+                        '14 ///////////////////////////////////////////////////////////////////////
+                        Dim ewe As Boolean = (CheckBox1.Checked And ((CheckBox2.Checked = False) And (CheckBox3.Checked And CheckBox4.Checked)))
+                        If ewe Then
+                            Dim dsfasf56678634 As StreamWriter
+                            dsfasf56678634 = File.CreateText("lists\" & ListBox1.SelectedItem & "14")
+                            dsfasf56678634.Close()
+                            Dim qweqwe As String = ListBox1.SelectedItem
+                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
+                            If lksjdkajxe Then
+                                File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
+
+                                File.Copy("lists\proxy14", "lists\" & ListBox1.SelectedItem & "proxy")
+                            End If
+                            Dim zxczxczxc As StreamReader = New StreamReader("Lists\" & qweqwe & "sites")
+
+                            Do While zxczxczxc.Peek <> -1
+                                Dim liuuf As String = zxczxczxc.ReadLine()
+
+                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & qweqwe & "proxy")
+                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+
+                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                arr(164) = vbCrLf
+                                arr(165) = "GoodDomains[i++] = " & Chr(34) & liuuf & Chr(34) & ";"
+                                File.WriteAllText("lists\" & qweqwe & "proxy", String.Join(vbCrLf, arr))
+                            Loop
+                            zxczxczxc.Close()
+
+                        End If
+
+                        '15//////////////////////////////////////////
+                        Dim qwewwww0 As Boolean = ((CheckBox1.Checked = False) And (CheckBox2.Checked And (CheckBox3.Checked And CheckBox4.Checked)))
+                        If qwewwww0 Then
+                            Dim dsfasf66666666 As StreamWriter
+                            dsfasf66666666 = File.CreateText("lists\" & ListBox1.SelectedItem & "15")
+                            dsfasf66666666.Close()
+                            Dim vrcwtw As String = ListBox1.SelectedItem
+                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
+                            If lksjdkajxe Then
+                                File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
+
+                                File.Copy("lists\proxy15", "lists\" & ListBox1.SelectedItem & "proxy")
+                            End If
+                            Dim zcxzczxc As StreamReader = New StreamReader("Lists\" & vrcwtw & "sites")
+
+                            Do While zcxzczxc.Peek <> -1
+                                Dim sfsfds As String = zcxzczxc.ReadLine()
+
+                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & vrcwtw & "proxy")
+                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+
+                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                arr(164) = vbCrLf
+                                arr(165) = "GoodDomains[i++] = " & Chr(34) & sfsfds & Chr(34) & ";"
+                                File.WriteAllText("lists\" & vrcwtw & "proxy", String.Join(vbCrLf, arr))
+                            Loop
+                            zcxzczxc.Close()
+                        End If
+                    End If
+
+                End If
+            End If
+        End If
+        ' When cftemp exists, the off branch is skipped as well, matching the check before the on
+        ' branch.
+        Dim sdfsdfferr88 As Boolean = File.Exists("lists\cftemp")
+        If sdfsdfferr88 Then
+            Exit Sub
+        End If
+        ' The off branch restores the blank template, swaps the markers back, removes the two
+        ' Firefox lines the on branch added, and rebuilds the Chrome shortcuts without arguments.
+        If RadioButton2.Checked = True Then
+            Dim aasllkjlkjl As Boolean = (ListBox1.SelectedItem = "")
+            If aasllkjlkjl Then
+                MsgBox("Please select a user name.")
+            Else
+
+                ' As in the on branch, the blank template is copied only over an existing per-user
+                ' proxy file. A user who was never filtered gets none.
+                Dim tyui As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
+                If tyui Then
+                    File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
+                    File.Copy("lists\blankproxy", "lists\" & ListBox1.SelectedItem & "proxy")
+                End If
+                ' Both "load" and "unload" markers are removed here; the on branch removes only
+                ' "unload".
+                Dim zxcv As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "load")
+                If zxcv Then
+                    File.Delete("lists\" & ListBox1.SelectedItem & "load")
+                End If
+                Dim vbnm As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "unload")
+                If vbnm Then
+                    File.Delete("lists\" & ListBox1.SelectedItem & "unload")
+                End If
+                ' A "changeoff" marker becomes "changeon". When there is no "changeoff", neither
+                ' marker is touched.
+                Dim esda As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "changeoff")
+                If esda Then
+                    File.Delete("lists\" & ListBox1.SelectedItem & "changeoff")
+                    Dim alskdja12 As Boolean = (Not (File.Exists("lists\" & ListBox1.SelectedItem & "changeon")))
+                    If alskdja12 Then
+                        Dim sw As StreamWriter
+                        sw = File.CreateText("lists\" & ListBox1.SelectedItem & "changeon")
+                        sw.Close()
+                    End If
+                End If
+                Dim lkjsd As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "contenton")
+                If lkjsd Then
+                    File.Delete("lists\" & ListBox1.SelectedItem & "contenton")
+                End If
+                ' Appending empty text creates "contentoff" if it is missing. The user is left
+                ' with "contentoff" and no "contenton".
+                File.AppendAllText("lists\" & ListBox1.SelectedItem & "contentoff", "")
+                'content filter off function
+                Dim oiwer As Boolean = Directory.Exists("C:\Documents and Settings\" & ListBox1.SelectedItem & "\Application Data\Mozilla\Firefox\Profiles\")
+                If oiwer Then
+                    Dim subdirectoryEntries As String() = Directory.GetDirectories("C:\Documents and Settings\" & ListBox1.SelectedItem & "\Application Data\Mozilla\Firefox\Profiles\", "*.*", _
+                                     SearchOption.TopDirectoryOnly)
+                    Dim subdirectory As String
+                    For Each subdirectory In subdirectoryEntries
+                        ' A prefstemp.js left from an interrupted run is removed first. The
+                        ' writers below append, so a leftover would otherwise be merged into the
+                        ' new prefs.js.
+                        Dim asdkljsadlkjsdl As Boolean = File.Exists("" & subdirectory & "\prefstemp.js")
+                        If asdkljsadlkjsdl Then
+                            File.Delete("" & subdirectory & "\prefstemp.js")
+                        End If
+                        ' prefs.js is filtered in two passes through prefstemp.js. Each pass drops
+                        ' every line exactly equal to one of the two lines the on branch appends,
+                        ' and a line with other spacing or quoting is kept. prefstemp.js comes
+                        ' into being only when a line is kept, so prefs.js must keep at least one
+                        ' line for the File.Move below to find it.
+                        Dim sr As New StreamReader("" & subdirectory & "\" & "prefs.js")
+                        Do While sr.Peek <> -1
+                            Dim line As String = sr.ReadLine()
+                            Dim qwoeiqwo2 As String = """"
+                            If line = "user_pref(" & qwoeiqwo2 & "network.proxy.autoconfig_url" & qwoeiqwo2 & ", " & qwoeiqwo2 & "file:///C:/Windows/system32/drivers/etc/proxy" & qwoeiqwo2 & ");" Then
+                                'don't write
+                            Else
+                                Dim sw As New StreamWriter("" & subdirectory & "\prefstemp.js", True)
+                                sw.WriteLine(line)
+                                sw.Close()
+                            End If
+                        Loop
+                        sr.Close()
+                        ' prefs.js is deleted first because File.Move fails when the destination
+                        ' exists. The move also uses up prefstemp.js, so the second pass starts
+                        ' with no temporary file.
+                        File.Delete("" & subdirectory & "\prefs.js")
+                        File.Move("" & subdirectory & "\prefstemp.js", "" & subdirectory & "\prefs.js")
+                        'second file
+                        Dim sr2 As StreamReader = New StreamReader("" & subdirectory & "\prefs.js")
+                        Do While sr2.Peek <> -1
+                            Dim line2 As String = sr2.ReadLine()
+                            Dim qwoeiqwo2 As String = """"
+                            If line2 = "user_pref(" & qwoeiqwo2 & "network.proxy.type" & qwoeiqwo2 & ", 2);" Then
+                                'dont write
+                            Else
+                                Dim sw As New StreamWriter("" & subdirectory & "\prefstemp.js", True)
+                                sw.WriteLine(line2)
+                                sw.Close()
+                            End If
+                        Loop
+                        sr2.Close()
+                        File.Delete("" & subdirectory & "\prefs.js")
+                        File.Move("" & subdirectory & "\prefstemp.js", "" & subdirectory & "\prefs.js")
+                    Next
+                    'chrome start''''
+
+                    Dim possdjsadhkasdkhaasd As Boolean = File.Exists("c:\documents and settings\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk") And (Not (Directory.Exists("c:\users\public")))
+
+                    ' This Chrome shortcut reset sits inside the Firefox profiles check. It runs
+                    ' only when the "Documents and Settings" Firefox profile folder exists for
+                    ' this user.
+                    If possdjsadhkasdkhaasd Then
+                        File.Delete("c:\documents and settings\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
+
+                        Dim wsh As New WshShell
+                        Dim wst As WshShortcut
+                        wst = wsh.CreateShortcut("c:\documents and settings\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
+                        ' With no Arguments set, the rebuilt shortcut starts Chrome without the
+                        ' flag the on branch added.
+                        wst.TargetPath = "C:\Documents and Settings\" & ListBox1.SelectedItem & "\Local Settings\Application Data\Google\Chrome\Application\chrome.exe"
+                        wst.IconLocation = "C:\Documents and Settings\" & ListBox1.SelectedItem & "\Local Settings\Application Data\Google\Chrome\Application\chrome.exe"
+                        wst.Save()
+                    End If
+                    Dim siodjasdij1 As Boolean = File.Exists("c:\documents and settings\" & ListBox1.SelectedItem & "\Start Menu\Programs\Google Chrome\Google Chrome.lnk") And (Not (Directory.Exists("c:\users\public")))
+
+                    If siodjasdij1 Then
+                        File.Delete("c:\documents and settings\" & ListBox1.SelectedItem & "\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
+
+                        Dim wsh As New WshShell
+                        Dim wst As WshShortcut
+                        wst = wsh.CreateShortcut("c:\documents and settings\" & ListBox1.SelectedItem & "\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
+                        wst.TargetPath = "C:\Documents and Settings\" & ListBox1.SelectedItem & "\Local Settings\Application Data\Google\Chrome\Application\chrome.exe"
+                        wst.IconLocation = "C:\Documents and Settings\" & ListBox1.SelectedItem & "\Local Settings\Application Data\Google\Chrome\Application\chrome.exe"
+                        wst.Save()
+                    End If
+
+                    '//////////////////////////////////////////////////////////////////////////////////////////////////
+                    Dim odishaosidfhj1 As Boolean = File.Exists("c:\users\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
+
+                    If odishaosidfhj1 Then
+                        File.Delete("c:\users\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
+
+                        Dim wsh As New WshShell
+                        Dim wst As WshShortcut
+                        wst = wsh.CreateShortcut("c:\users\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
+                        wst.TargetPath = "C:\users\" & ListBox1.SelectedItem & "\AppData\Local\Google\Chrome\Application\chrome.exe"
+                        wst.IconLocation = "C:\users\" & ListBox1.SelectedItem & "\AppData\Local\Google\Chrome\Application\chrome.exe"
+                        wst.Save()
+                    End If
+                    '////////////////////////////////////////////////////////////////////////////////////////////
+                    Dim sfhsdiofhsif As Boolean = File.Exists("c:\users\" & ListBox1.SelectedItem & "\AppData\Roaming\Microsoft\Windows\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
+
+                    If sfhsdiofhsif = True Then
+                        File.Delete("c:\users\" & ListBox1.SelectedItem & "\AppData\Roaming\Microsoft\Windows\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
+
+                        Dim wsh As New WshShell
+                        Dim wst As WshShortcut
+                        wst = wsh.CreateShortcut("c:\users\" & ListBox1.SelectedItem & "\AppData\Roaming\Microsoft\Windows\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
+                        wst.TargetPath = "C:\users\" & ListBox1.SelectedItem & "\AppData\Local\Google\Chrome\Application\chrome.exe"
+                        wst.IconLocation = "C:\users\" & ListBox1.SelectedItem & "\AppData\Local\Google\Chrome\Application\chrome.exe"
+                        wst.Save()
+                    End If
+                    'chrome end''''''''
+                End If
+
+                Form26.Show()
+                Form26.Label1.Text = "Internet Filter turned off for user: " & ListBox1.SelectedItem
+                Label20.Text = "Content filtering is OFF for " & ListBox1.SelectedItem & ". DO NOT OPEN YOUR BROWSER FOR 20 SECONDS! HIT OKAY FOR CHANGES TO BE MADE!"
+                'delete categories
+                Dim lkjadslkj0 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "0")
+                If lkjadslkj0 Then
+                    File.Delete("lists\" & ListBox1.SelectedItem & "0")
+                End If
+                Dim lkjadslkj1 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "1")
+                If lkjadslkj1 Then
+                    File.Delete("lists\" & ListBox1.SelectedItem & "1")
+                End If
+                Dim lkjadslkj2 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "2")
+                If lkjadslkj2 Then
+                    File.Delete("lists\" & ListBox1.SelectedItem & "2")
+                End If
+                Dim lkjadslkj3 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "3")
+                If lkjadslkj3 Then
+                    File.Delete("lists\" & ListBox1.SelectedItem & "3")
+                End If
+                Dim lkjadslkj4 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "4")
+                If lkjadslkj4 Then
+                    File.Delete("lists\" & ListBox1.SelectedItem & "4")
+                End If
+                Dim lkjadslkj5 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "5")
+                If lkjadslkj5 Then
+                    File.Delete("lists\" & ListBox1.SelectedItem & "5")
+                End If
+                Dim lkjadslkj6 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "6")
+                If lkjadslkj6 Then
+                    File.Delete("lists\" & ListBox1.SelectedItem & "6")
+                End If
+                Dim lkjadslkj7 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "7")
+                If lkjadslkj7 Then
+                    File.Delete("lists\" & ListBox1.SelectedItem & "7")
+                End If
+                Dim lkjadslkj8 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "8")
+                If lkjadslkj8 Then
+                    File.Delete("lists\" & ListBox1.SelectedItem & "8")
+                End If
+                Dim lkjadslkj9 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "9")
+                If lkjadslkj9 Then
+                    File.Delete("lists\" & ListBox1.SelectedItem & "9")
+                End If
+                Dim lkjadslkj10 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "10")
+                If lkjadslkj10 Then
+                    File.Delete("lists\" & ListBox1.SelectedItem & "10")
+                End If
+                Dim lkjadslkj11 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "11")
+                If lkjadslkj11 Then
+                    File.Delete("lists\" & ListBox1.SelectedItem & "11")
+                End If
+                'delete categories end
+                CheckBox1.Checked = False
+                CheckBox2.Checked = False
+                CheckBox3.Checked = False
+                CheckBox4.Checked = False
+            End If
+        End If
+
+    End Sub
+End Class
