@@ -40,7 +40,7 @@ Public Class TWBService
                 If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon") And Not File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon1") Then
                     If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder) Then
                         If File.Exists("c:\windows\system32\drivers\etc\hosts") Then
-                            File.Delete("C:\windows\system32\drivers\etc\hosts")
+                            File.Delete("c:\windows\system32\drivers\etc\hosts")
                             File.Copy("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder, "c:\windows\system32\drivers\etc\hosts")
                         End If
                     End If
@@ -69,7 +69,7 @@ Public Class TWBService
                 ElseIf File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon1") And File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon") Then
                     If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder) Then
                         If File.Exists("c:\windows\system32\drivers\etc\hosts") Then
-                            File.Delete("C:\windows\system32\drivers\etc\hosts")
+                            File.Delete("c:\windows\system32\drivers\etc\hosts")
                             File.Copy("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder, "c:\windows\system32\drivers\etc\hosts")
                         End If
                     End If
@@ -122,7 +122,7 @@ Public Class TWBService
                 If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon") And Not File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon1") Then
                     If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder) Then
                         If File.Exists("c:\windows\system32\drivers\etc\hosts") Then
-                            File.Delete("C:\windows\system32\drivers\etc\hosts")
+                            File.Delete("c:\windows\system32\drivers\etc\hosts")
                             File.Copy("c:\program files\solravo studios\web blocker\lists\" & userfolder, "c:\windows\system32\drivers\etc\hosts")
                         End If
                     End If
@@ -151,7 +151,7 @@ Public Class TWBService
                 ElseIf File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon1") And File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon") Then
                     If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder) Then
                         If File.Exists("c:\windows\system32\drivers\etc\hosts") Then
-                            File.Delete("C:\windows\system32\drivers\etc\hosts")
+                            File.Delete("c:\windows\system32\drivers\etc\hosts")
                             File.Copy("c:\program files\solravo studios\web blocker\lists\" & userfolder, "c:\windows\system32\drivers\etc\hosts")
                         End If
                     End If

@@ -96,9 +96,9 @@ Partial Public Class Form2
                 Dim fs2 As StreamWriter = File.CreateText("lists\listboxtemp.txt")
                 While fs.Peek <> -1
                     line = fs.ReadLine()
-                    ' Every history line must be at least 15 characters, because Remove(0, 15)
-                    ' throws on shorter ones; a 20-character line keeps its last 5.
-                    fs2.WriteLine(line.Remove(0, 15))
+                    ' Every line must be at least 13 characters, because Remove(0, 13) strips
+                    ' the "203.0.113.10 " prefix and throws on shorter ones.
+                    fs2.WriteLine(line.Remove(0, 13))
                 End While
                 fs.Close()
                 fs2.Close()

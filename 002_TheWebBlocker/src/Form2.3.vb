@@ -4,7 +4,7 @@ Partial Public Class Form2
 
     Friend WithEvents Label3 As System.Windows.Forms.Label
 
-    Dim blockArray() As String
+    Dim blockArray(1) As String
     Private i As Integer
 
     Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button5.Click
@@ -87,7 +87,7 @@ Partial Public Class Form2
                 line = readFile.ReadLine
                 If line.Length < 11 Then
                 Else
-                    writeFile.WriteLine(line.Remove(0, 15))
+                    writeFile.WriteLine(line.Remove(0, 13))
                 End If
             End While
             readFile.Close()

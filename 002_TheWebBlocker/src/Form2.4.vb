@@ -274,7 +274,7 @@ Partial Public Class Form2
                             ' The user's "sites" list must exist, or StreamReader throws after the
                             ' marker and template copy are already in place. An empty list leaves
                             ' the template unchanged.
-                            Dim c1 As StreamReader = New StreamReader("Lists\" & dasdasd1 & "sites")
+                            Dim c1 As StreamReader = New StreamReader("lists\" & dasdasd1 & "sites")
 
                             Do While c1.Peek <> -1
                                 Dim fssywe As String = c1.ReadLine()
@@ -312,7 +312,7 @@ Partial Public Class Form2
 
                                 File.Copy("lists\proxy1", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim c1 As StreamReader = New StreamReader("Lists\" & dasdasd1 & "sites")
+                            Dim c1 As StreamReader = New StreamReader("lists\" & dasdasd1 & "sites")
 
                             Do While c1.Peek <> -1
                                 Dim fssywe As String = c1.ReadLine()
@@ -341,7 +341,7 @@ Partial Public Class Form2
 
                                 File.Copy("lists\proxy2", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim d4 As StreamReader = New StreamReader("Lists\" & dssacaxzxz & "sites")
+                            Dim d4 As StreamReader = New StreamReader("lists\" & dssacaxzxz & "sites")
 
                             Do While d4.Peek <> -1
                                 Dim xzcxzc As String = d4.ReadLine()
@@ -371,7 +371,7 @@ Partial Public Class Form2
 
                                 File.Copy("lists\proxy3", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim vsd As StreamReader = New StreamReader("Lists\" & xz23xz & "sites")
+                            Dim vsd As StreamReader = New StreamReader("lists\" & xz23xz & "sites")
 
                             Do While vsd.Peek <> -1
                                 Dim dg As String = vsd.ReadLine()
@@ -400,7 +400,7 @@ Partial Public Class Form2
 
                                 File.Copy("lists\proxy4", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim ze As StreamReader = New StreamReader("Lists\" & zz234 & "sites")
+                            Dim ze As StreamReader = New StreamReader("lists\" & zz234 & "sites")
 
                             Do While ze.Peek <> -1
                                 Dim zlssf As String = ze.ReadLine()
@@ -428,7 +428,7 @@ Partial Public Class Form2
 
                                 File.Copy("lists\proxy5", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim zxczzxc As StreamReader = New StreamReader("Lists\" & x23eee & "sites")
+                            Dim zxczzxc As StreamReader = New StreamReader("lists\" & x23eee & "sites")
 
                             Do While zxczzxc.Peek <> -1
                                 Dim feqqe As String = zxczzxc.ReadLine()
@@ -457,7 +457,7 @@ Partial Public Class Form2
 
                                 File.Copy("lists\proxy6", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim zzzzz As StreamReader = New StreamReader("Lists\" & eeeee & "sites")
+                            Dim zzzzz As StreamReader = New StreamReader("lists\" & eeeee & "sites")
 
                             Do While zzzzz.Peek <> -1
                                 Dim zzzz1 As String = zzzzz.ReadLine()
@@ -486,7 +486,7 @@ Partial Public Class Form2
 
                                 File.Copy("lists\proxy7", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim zxczxc As StreamReader = New StreamReader("Lists\" & zazakz & "sites")
+                            Dim zxczxc As StreamReader = New StreamReader("lists\" & zazakz & "sites")
 
                             Do While zxczxc.Peek <> -1
                                 Dim zxc11 As String = zxczxc.ReadLine()
@@ -514,7 +514,7 @@ Partial Public Class Form2
 
                                 File.Copy("lists\proxy8", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim xzwwsad As StreamReader = New StreamReader("Lists\" & c23zxc & "sites")
+                            Dim xzwwsad As StreamReader = New StreamReader("lists\" & c23zxc & "sites")
 
                             Do While xzwwsad.Peek <> -1
                                 Dim zzzz111 As String = xzwwsad.ReadLine()
@@ -543,7 +543,7 @@ Partial Public Class Form2
 
                                 File.Copy("lists\proxy9", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim poooy As StreamReader = New StreamReader("Lists\" & shygy & "sites")
+                            Dim poooy As StreamReader = New StreamReader("lists\" & shygy & "sites")
 
                             Do While poooy.Peek <> -1
                                 Dim xbhgy As String = poooy.ReadLine()
@@ -572,7 +572,7 @@ Partial Public Class Form2
 
                                 File.Copy("lists\proxy10", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim dlgfjhk As StreamReader = New StreamReader("Lists\" & shygldjhy & "sites")
+                            Dim dlgfjhk As StreamReader = New StreamReader("lists\" & shygldjhy & "sites")
 
                             Do While dlgfjhk.Peek <> -1
                                 Dim dfsgjh As String = dlgfjhk.ReadLine()
@@ -601,7 +601,7 @@ Partial Public Class Form2
 
                                 File.Copy("lists\proxy11", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim jkjk As StreamReader = New StreamReader("Lists\" & wewe & "sites")
+                            Dim jkjk As StreamReader = New StreamReader("lists\" & wewe & "sites")
 
                             Do While jkjk.Peek <> -1
                                 Dim ghgg As String = jkjk.ReadLine()
@@ -630,7 +630,7 @@ Partial Public Class Form2
 
                                 File.Copy("lists\proxy13", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim asdasd1 As StreamReader = New StreamReader("Lists\" & zxzx & "sites")
+                            Dim asdasd1 As StreamReader = New StreamReader("lists\" & zxzx & "sites")
 
                             Do While asdasd1.Peek <> -1
                                 Dim asddd1 As String = asdasd1.ReadLine()
@@ -660,7 +660,7 @@ Partial Public Class Form2
 
                                 File.Copy("lists\proxy14", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim zxczxczxc As StreamReader = New StreamReader("Lists\" & qweqwe & "sites")
+                            Dim zxczxczxc As StreamReader = New StreamReader("lists\" & qweqwe & "sites")
 
                             Do While zxczxczxc.Peek <> -1
                                 Dim liuuf As String = zxczxczxc.ReadLine()
@@ -690,7 +690,7 @@ Partial Public Class Form2
 
                                 File.Copy("lists\proxy15", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim zcxzczxc As StreamReader = New StreamReader("Lists\" & vrcwtw & "sites")
+                            Dim zcxzczxc As StreamReader = New StreamReader("lists\" & vrcwtw & "sites")
 
                             Do While zcxzczxc.Peek <> -1
                                 Dim sfsfds As String = zcxzczxc.ReadLine()

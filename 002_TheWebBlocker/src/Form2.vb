@@ -19,7 +19,7 @@ Partial Public Class Form2
     ''' Each load backs up hosts, installs and starts the two services when absent, rebuilds the
     ''' profile list and lists\sid, and makes sure each user has a block-list file.
     ''' </summary>
-    Private Sub Form2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Form2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim setup As Boolean
         Dim setup2 As Boolean
         ' The backup is made only once. An existing hostsbak is never overwritten, so it keeps the
@@ -119,7 +119,7 @@ Partial Public Class Form2
                 kp13.Start()
             End If
         End If
-        If Directory.Exists("c:\Users") = True Then
+        If Directory.Exists("C:\users") = True Then
             Dim profiles As String() = Directory.GetDirectories("C:\users", "*.*", _
                                           SearchOption.TopDirectoryOnly)
 
@@ -408,11 +408,11 @@ Partial Public Class Form2
 
                 For Each item As String In Subkey2.GetValueNames()
 
-                    ' This name test is case-sensitive. The GetValue lookup below is not, because
-                    ' registry value names ignore case.
+                    ' This name test is case-sensitive, and so is the GetValue lookup below under
+                    ' Mono, so both spell the name alike.
                     If item = "ProfileImagePath" Then
                         Dim home As String
-                        home = Subkey2.GetValue("profileimagepath")
+                        home = Subkey2.GetValue("ProfileImagePath")
                         Dim home2 As String
                         home2 = home.Remove(0, 26)
                         Dim last_pos As Integer = home2.LastIndexOf("\")
@@ -448,7 +448,7 @@ Partial Public Class Form2
 
                     If item = "ProfileImagePath" Then
                         Dim home As String
-                        home = Subkey2.GetValue("profileimagepath")
+                        home = Subkey2.GetValue("ProfileImagePath")
                         Dim home2 As String
                         home2 = home.Remove(0, 9)
                         Dim last_pos As Integer = home2.LastIndexOf("\")
@@ -554,11 +554,10 @@ Partial Public Class Form2
 
             Dim filename As String
             filename = ListBox1.SelectedItem
-            ' File.Copy does not overwrite, and Windows file names ignore case, so listbox.txt is
-            ' the same file as ListBox.txt.
+            ' File.Copy does not overwrite, so listbox.txt is deleted first.
             File.Delete("listbox.txt")
 
-            File.Copy("lists\" & filename, "ListBox.txt")
+            File.Copy("lists\" & filename, "listbox.txt")
 
             Dim fle As StreamReader
             ' This file comes from the refresh at the end of this handler, with prefixes already
@@ -600,8 +599,8 @@ Partial Public Class Form2
                     If (arrLines(index) <> ListBox2.SelectedItem) Then
                         ' The 13-character prefix is put back on both lines so the rewritten file
                         ' keeps the format that the refresh below strips.
-                        writer.WriteLine("203.0.113.103" & arrLines(index))
-                        writer.WriteLine("203.0.113.103" & arrResp(index))
+                        writer.WriteLine("203.0.113.10 " & arrLines(index))
+                        writer.WriteLine("203.0.113.10 " & arrResp(index))
                     Else
                         yes = True
                     End If

@@ -1,0 +1,3 @@
+Public Class Form21
+    Inherits MessageForm
+End Class

@@ -1,0 +1,7 @@
+Public Class Form26
+    Inherits MessageForm
+
+    Protected Overrides Sub OnOK()
+        MarkChange()
+    End Sub
+End Class

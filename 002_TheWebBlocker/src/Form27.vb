@@ -1,0 +1,3 @@
+Public Class Form27
+    Inherits MessageForm
+End Class
