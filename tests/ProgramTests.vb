@@ -16,6 +16,16 @@ Public Class ProgramTests
         Return list.Items.Cast(Of String)().ToArray()
     End Function
 
+    ''' <summary>Lays out alice's Firefox profile and Chrome shortcut, then opens Form2 on alice.</summary>
+    Private Shared Function OpenWithBrowsers(ByVal machine As Machine, ByVal prefs As IEnumerable(Of String), ByVal link As String()) As Form2
+        Directory.CreateDirectory(Profile)
+        File.WriteAllLines(Profile & "\prefs.js", prefs)
+        File.WriteAllLines(Shortcut, link)
+        Dim form As Form2 = machine.Open()
+        form.ListBox1.SelectedItem = "alice"
+        Return form
+    End Function
+
     <Fact>
     Public Sub LoadListsUsersInstallsServicesAndPreparesFiles()
         Using machine As New Machine("alice", "bob")
@@ -127,8 +137,10 @@ Public Class ProgramTests
             Machine.Answer(AddressOf form.Button3.PerformClick, "Yes")
             Assert.Equal(Entries("other.org"), File.ReadAllLines("lists\alice"))
             Assert.Equal({"other.org"}, Shown(form.ListBox2))
+            File.WriteAllText("lists\alicechangeoff", "")
             Machine.Forms.Form24.Button1.PerformClick()
             Assert.True(File.Exists("lists\alicechangeon"))
+            Assert.False(File.Exists("lists\alicechangeoff"))
         End Using
     End Sub
 
@@ -154,11 +166,7 @@ Public Class ProgramTests
             File.WriteAllLines("lists\alicesites", {"kids.org", "school.edu"})
             File.WriteAllText("lists\alicecontentoff", "")
             File.WriteAllText("lists\aliceallsiteson", "")
-            Directory.CreateDirectory(Profile)
-            File.WriteAllText(Profile & "\prefs.js", "user_pref(""a"", 1);" & vbCrLf)
-            File.WriteAllText(Shortcut, "")
-            Dim form As Form2 = machine.Open()
-            form.ListBox1.SelectedItem = "alice"
+            Dim form As Form2 = OpenWithBrowsers(machine, {"user_pref(""a"", 1);"}, {})
             form.RadioButton1.Checked = True
             form.CheckBox1.Checked = True
             form.CheckBox3.Checked = True
@@ -193,11 +201,7 @@ Public Class ProgramTests
             For Each marker As String In {"contenton", "changeoff", "4"}
                 File.WriteAllText("lists\alice" & marker, "")
             Next
-            Directory.CreateDirectory(Profile)
-            File.WriteAllLines(Profile & "\prefs.js", {"user_pref(""a"", 1);"}.Concat(FirefoxLines))
-            File.WriteAllLines(Shortcut, {"Arguments=--v8-proxy-resolver"})
-            Dim form As Form2 = machine.Open()
-            form.ListBox1.SelectedItem = "alice"
+            Dim form As Form2 = OpenWithBrowsers(machine, {"user_pref(""a"", 1);"}.Concat(FirefoxLines), {"Arguments=--v8-proxy-resolver"})
             form.RadioButton2.Checked = True
 
             Assert.Empty(Machine.Answer(AddressOf form.Button6.PerformClick))
