@@ -64,21 +64,25 @@ Public Class ProgramTests
             File.WriteAllLines("lists\alice", Entries("example.com", "example.com", "other.org"))
             File.WriteAllText("lists\alicecontenton", "")
             File.WriteAllText("lists\alice4", "")
+            File.WriteAllText("lists\alicehistory", "example.com" & vbCrLf & "news.test" & vbCrLf)
             Dim form As Form2 = machine.Open()
 
             form.ListBox1.SelectedItem = "alice"
             Assert.Equal({"example.com", "other.org"}, Shown(form.ListBox2))
+            Assert.Equal({"example.com", "news.test"}, Shown(form.ListBox3))
             Assert.Equal("Content filtering is ON for alice", form.Label20.Text)
             Assert.Equal({True, False, True, False}, {form.CheckBox1.Checked, form.CheckBox2.Checked, form.CheckBox3.Checked, form.CheckBox4.Checked})
 
             form.ListBox1.SelectedItem = "bob"
             Assert.Empty(form.ListBox2.Items)
+            Assert.Empty(form.ListBox3.Items)
             Assert.Equal("Content filtering is OFF for bob", form.Label20.Text)
             Assert.False(form.CheckBox1.Checked Or form.CheckBox3.Checked)
 
             form.ListBox1.SelectedItem = "All Users"
             Assert.False(form.Button5.Enabled Or form.Button6.Enabled Or form.RadioButton1.Enabled Or form.CheckBox1.Enabled)
             Assert.Equal("Content filtering can not be applied to All Users.", form.Label20.Text)
+            Assert.True(form.Label22.Visible And form.Label22.Right <= form.Label16.Left)
         End Using
     End Sub
 
@@ -86,9 +90,9 @@ Public Class ProgramTests
     Public Sub AddingAnAddressAppendsItsHostsLinesAndMarksTheChange()
         Using machine As New Machine("alice")
             File.WriteAllText("lists\alicechangeoff", "")
+            File.WriteAllLines("lists\alicehistory", {"example.com", "news.test"})
             Dim form As Form2 = machine.Open()
             form.ListBox1.SelectedItem = "alice"
-            form.ListBox3.Items.Add("example.com")
             form.ListBox3.SelectedItem = "example.com"
 
             Assert.Empty(Machine.Answer(AddressOf form.Button5.PerformClick))
@@ -104,9 +108,9 @@ Public Class ProgramTests
     Public Sub AddingIsRefusedForAListedOrMissingAddressAndAFullList()
         Using machine As New Machine("alice")
             File.WriteAllLines("lists\alice", Entries("example.com"))
+            File.WriteAllLines("lists\alicehistory", {"example.com", "new.org"})
             Dim form As Form2 = machine.Open()
             form.ListBox1.SelectedItem = "alice"
-            form.ListBox3.Items.AddRange({"example.com", "new.org"})
 
             form.ListBox3.SelectedItem = "example.com"
             Assert.Equal({"Error: example.com already in user's block list."}, Machine.Answer(AddressOf form.Button5.PerformClick))

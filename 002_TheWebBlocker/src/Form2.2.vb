@@ -26,7 +26,7 @@ Partial Public Class Form2
     ''' "lists\" folder, so paths depend on the current working directory.
     ''' </summary>
     Private Sub ListBox1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListBox1.SelectedIndexChanged
-        ' An empty selection skips the label and control updates here and the history load below.
+        ' An empty selection skips the label and control updates here and the block-list load below.
         If ListBox1.SelectedItem = "" Then
         ElseIf ListBox1.SelectedItem <> "All Users" Then
             Label11.Text = "" & ListBox1.SelectedItem & "'s"
@@ -44,6 +44,14 @@ Partial Public Class Form2
             Label14.Show()
             Label22.Hide()
             ListBox3.Items.Clear()
+            ' The "<user>history" file, written by the URL service, holds one visited address a line.
+            If File.Exists("lists\" & ListBox1.SelectedItem & "history") Then
+                Dim history As StreamReader = File.OpenText("lists\" & ListBox1.SelectedItem & "history")
+                While history.Peek <> -1
+                    ListBox3.Items.Add(history.ReadLine())
+                End While
+                history.Close()
+            End If
             ' The "<user>sites" file is the blocked-site list; it is created empty so later reads
             ' of it find a file.
             If Not File.Exists("lists\" & ListBox1.SelectedItem & "sites") Then
@@ -86,7 +94,7 @@ Partial Public Class Form2
             ListBox2.Items.Clear()
             str = ListBox1.SelectedItem
 
-            ' The history file is named after the user alone; if it is missing, an empty one is
+            ' The block list is named after the user alone; if it is missing, an empty one is
             ' created instead.
             If File.Exists("lists\" & str) Then
 

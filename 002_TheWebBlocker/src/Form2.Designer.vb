@@ -111,9 +111,9 @@ Partial Class Form2
         '
         'Label22
         '
-        Me.Label22.AutoSize = True
         Me.Label22.Location = New System.Drawing.Point(400, 26)
         Me.Label22.Name = "Label22"
+        Me.Label22.Size = New System.Drawing.Size(200, 30)
         Me.Label22.Text = ""
         Me.Label22.Visible = False
         '
@@ -232,8 +232,8 @@ Partial Class Form2
         Me.Controls.Add(Me.Label16)
         Me.Controls.Add(Me.Label15)
         Me.Controls.Add(Me.Button5)
-        Me.Controls.Add(Me.ListBox3)
         Me.Controls.Add(Me.Label22)
+        Me.Controls.Add(Me.ListBox3)
         Me.Controls.Add(Me.Label14)
         Me.Controls.Add(Me.Label13)
         Me.Controls.Add(Me.Button2)
