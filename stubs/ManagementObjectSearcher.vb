@@ -4,21 +4,30 @@
 Namespace System.Management
 
     Public Class ManagementObjectSearcher
+        Inherits ComponentModel.Component
         Private ReadOnly query As String
 
         Public Sub New(ByVal queryString As String)
             query = queryString
         End Sub
 
-        Public Function [Get]() As ManagementObject()
-            Dim found As New List(Of ManagementObject)
+        Public Function [Get]() As ManagementObjectCollection
+            Dim found As New ManagementObjectCollection
             If query.ToLowerInvariant().EndsWith(" from win32_computersystem") Then
                 Dim computer As New ManagementObject
                 computer.properties("UserName") = Environment.UserDomainName & "\" & Environment.UserName
                 found.Add(computer)
             End If
-            Return found.ToArray()
+            Return found
         End Function
+    End Class
+
+    Public Class ManagementObjectCollection
+        Inherits List(Of ManagementObject)
+        Implements IDisposable
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     Public Class ManagementObject

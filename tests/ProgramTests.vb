@@ -51,8 +51,10 @@ Public Class ProgramTests
             Assert.True(File.Exists("lists\mcafee"))
 
             File.WriteAllText(Machine.Hosts, "changed")
+            File.Delete("lists\proxy12")
             form.Dispose()
-            Assert.Empty(Machine.Answer(Sub() machine.Open()))
+            Assert.Empty(Machine.Answer(Sub() form = machine.Open()))
+            Assert.Equal(3, form.ListBox1.Items.Count)
             Assert.NotEqual("changed", File.ReadAllText(Machine.Hosts & "bak"))
             Assert.DoesNotContain(Application.OpenForms.OfType(Of Form)(), Function(f) TypeOf f Is Form28 OrElse TypeOf f Is Form29)
         End Using
@@ -89,14 +91,16 @@ Public Class ProgramTests
     <Fact>
     Public Sub AddingAnAddressAppendsItsHostsLinesAndMarksTheChange()
         Using machine As New Machine("alice")
+            File.WriteAllLines("lists\alice", {"", "# block list"})
             File.WriteAllText("lists\alicechangeoff", "")
             File.WriteAllLines("lists\alicehistory", {"example.com", "news.test"})
             Dim form As Form2 = machine.Open()
             form.ListBox1.SelectedItem = "alice"
+            Assert.Empty(form.ListBox2.Items)
             form.ListBox3.SelectedItem = "example.com"
 
             Assert.Empty(Machine.Answer(AddressOf form.Button5.PerformClick))
-            Assert.Equal(Entries("example.com"), File.ReadAllLines("lists\alice"))
+            Assert.Equal({"", "# block list"}.Concat(Entries("example.com")), File.ReadAllLines("lists\alice"))
             Assert.Equal({"example.com"}, Shown(form.ListBox2))
             Assert.True(File.Exists("lists\alicechangeon"))
             Assert.False(File.Exists("lists\alicechangeoff"))
@@ -129,13 +133,13 @@ Public Class ProgramTests
     <Fact>
     Public Sub DeletingAnAddressKeepsTheOtherEntries()
         Using machine As New Machine("alice")
-            File.WriteAllLines("lists\alice", Entries("example.com", "other.org"))
+            File.WriteAllLines("lists\alice", {"# block list"}.Concat(Entries("example.com", "other.org")))
             Dim form As Form2 = machine.Open()
             form.ListBox1.SelectedItem = "alice"
 
             form.ListBox2.SelectedItem = "example.com"
             Assert.Equal({"Delete 'example.com' from alice's block list?"}, Machine.Answer(AddressOf form.Button3.PerformClick, "No"))
-            Assert.Equal(Entries("example.com", "other.org"), File.ReadAllLines("lists\alice"))
+            Assert.Equal({"# block list"}.Concat(Entries("example.com", "other.org")), File.ReadAllLines("lists\alice"))
 
             form.ListBox2.SelectedItem = "example.com"
             Machine.Answer(AddressOf form.Button3.PerformClick, "Yes")
@@ -205,6 +209,9 @@ Public Class ProgramTests
             For Each marker As String In {"contenton", "changeoff", "4"}
                 File.WriteAllText("lists\alice" & marker, "")
             Next
+            Directory.CreateDirectory(Profile.Replace("p1", "p3"))
+            Directory.CreateDirectory(Profile.Replace("p1", "p2"))
+            File.WriteAllLines(Profile.Replace("p1", "p2") & "\prefs.js", FirefoxLines)
             Dim form As Form2 = OpenWithBrowsers(machine, {"user_pref(""a"", 1);"}.Concat(FirefoxLines), {"Arguments=--v8-proxy-resolver"})
             form.RadioButton2.Checked = True
 
@@ -214,6 +221,13 @@ Public Class ProgramTests
             Assert.False(File.Exists("lists\alicecontenton") Or File.Exists("lists\alicechangeoff") Or File.Exists("lists\alice4"))
             Assert.True(File.Exists("lists\alicechangeon"))
             Assert.Equal({"user_pref(""a"", 1);"}, File.ReadAllLines(Profile & "\prefs.js"))
+            Assert.Equal("", File.ReadAllText(Profile.Replace("p1", "p2") & "\prefs.js"))
+            Assert.False(File.Exists(Profile.Replace("p1", "p3") & "\prefs.js"))
+            Assert.Contains("Arguments=", File.ReadAllLines(Shortcut))
+
+            Directory.Delete(Path.GetDirectoryName(Profile), True)
+            File.WriteAllLines(Shortcut, {"Arguments=--v8-proxy-resolver"})
+            Assert.Empty(Machine.Answer(AddressOf form.Button6.PerformClick))
             Assert.Contains("Arguments=", File.ReadAllLines(Shortcut))
             File.Delete("lists\alicechangeon")
             Machine.Forms.Form26.Button1.PerformClick()

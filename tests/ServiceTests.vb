@@ -14,6 +14,12 @@ Public Class ServiceTests
             File.WriteAllText(lists & "bobchangeoff", "")
             File.WriteAllText(lists & user & "changeon", "")
 
+            Using File.Open(lists & user, FileMode.Open, FileAccess.Read, FileShare.None)
+                Machine.Tick()
+            End Using
+            Assert.Equal("127.0.0.1 localhost" & vbCrLf, File.ReadAllText(Machine.Hosts))
+            Assert.False(File.Exists(lists & user & "changeon1"))
+
             Machine.Tick()
             Assert.Equal("203.0.113.10 example.com" & vbCrLf, File.ReadAllText(Machine.Hosts))
             Assert.Equal("script", File.ReadAllText(Proxy))

@@ -26,171 +26,170 @@ Public Class TWBService
 
     Private Sub OnTimedEvent(ByVal state As Object)
 
-        If Directory.Exists("c:\program files (x86)\solravo studios") = True Then
-            Dim j As String = ""
-            Dim query As String = "select * from Win32_ComputerSystem"
-            Dim search As New System.Management.ManagementObjectSearcher(query)
-            For Each mob As System.Management.ManagementObject In search.Get()
-                j = mob("username")
-                Exit For
-            Next
-            If j <> "" Then
-                Dim i As Integer = j.LastIndexOf("\")
-                Dim userfolder As String = j.Substring(i + 1)
-                If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon") And Not File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon1") Then
-                    If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder) Then
-                        If File.Exists("c:\windows\system32\drivers\etc\hosts") Then
-                            File.Delete("c:\windows\system32\drivers\etc\hosts")
-                            File.Copy("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder, "c:\windows\system32\drivers\etc\hosts")
-                        End If
-                    End If
-                    If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "proxy") Then
-                        File.Delete("c:\windows\system32\drivers\etc\proxy")
-                        File.Copy("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "proxy", "c:\windows\system32\drivers\etc\proxy")
-                    End If
-                    If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\userfolder") Then
-                        Dim objReader As New System.IO.StreamReader("c:\program files (x86)\solravo studios\web blocker\lists\userfolder")
-                        Do While objReader.Peek() <> -1
-                            Dim files As String = objReader.ReadLine()
-                            If files <> "" And files <> userfolder And files <> "All Users" And files <> "Default Users" Then
-                                If Not File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeon") Then
-                                    File.Delete("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeoff")
-                                    Dim Lists1 As System.IO.StreamWriter
-                                    Lists1 = File.CreateText("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeon")
-                                    Lists1.Close()
-                                End If
+        ' A file that is locked or in use ends this tick only. The markers stay as they were, so
+        ' the next tick tries the same copy again.
+        Try
+            If Directory.Exists("c:\program files (x86)\solravo studios") = True Then
+                Dim j As String = ""
+                Dim query As String = "select * from Win32_ComputerSystem"
+                Using search As New System.Management.ManagementObjectSearcher(query), found As System.Management.ManagementObjectCollection = search.Get()
+                    For Each mob As System.Management.ManagementObject In found
+                        j = mob("username")
+                        Exit For
+                    Next
+                End Using
+                If j <> "" Then
+                    Dim i As Integer = j.LastIndexOf("\")
+                    Dim userfolder As String = j.Substring(i + 1)
+                    If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon") And Not File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon1") Then
+                        If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder) Then
+                            If File.Exists("c:\windows\system32\drivers\etc\hosts") Then
+                                File.Copy("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder, "c:\windows\system32\drivers\etc\hosts", True)
                             End If
-                        Loop
-                        objReader.Close()
-                    End If
-                    Dim Lists As System.IO.StreamWriter
-                    Lists = File.CreateText("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon1")
-                    Lists.Close()
-                ElseIf File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon1") And File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon") Then
-                    If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder) Then
-                        If File.Exists("c:\windows\system32\drivers\etc\hosts") Then
-                            File.Delete("c:\windows\system32\drivers\etc\hosts")
-                            File.Copy("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder, "c:\windows\system32\drivers\etc\hosts")
                         End If
-                    End If
-                    If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\userfolder") Then
-                        Dim objReader As New System.IO.StreamReader("c:\program files (x86)\solravo studios\web blocker\lists\userfolder")
-                        Do While objReader.Peek() <> -1
-                            Dim files As String = objReader.ReadLine()
-                            If files <> "" And files <> userfolder And files <> "All Users" And files <> "Default Users" Then
-                                If Not File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeon") Then
-                                    File.Delete("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeoff")
-                                    Dim Lists1 As System.IO.StreamWriter
-                                    Lists1 = File.CreateText("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeon")
-                                    Lists1.Close()
-                                End If
-                            End If
-                        Loop
-                        objReader.Close()
-                    End If
-                    If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon") Then
-                        File.Delete("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon")
-                    End If
-                    If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon1") Then
-                        File.Delete("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon1")
-                    End If
-                    Dim Lists As System.IO.StreamWriter
-                    Lists = File.CreateText("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeoff")
-                    Lists.Close()
-                End If
-                If File.Exists("c:\windows\system32\drivers\etc\proxy") Then
-                    Dim info As IO.FileInfo = My.Computer.FileSystem.GetFileInfo("c:\windows\system32\drivers\etc\proxy")
-                    If info.Length = 0 Then
                         If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "proxy") Then
-                            File.Delete("c:\windows\system32\drivers\etc\proxy")
-                            File.Copy("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "proxy", "c:\windows\system32\drivers\etc\proxy")
+                            File.Copy("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "proxy", "c:\windows\system32\drivers\etc\proxy", True)
+                        End If
+                        If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\userfolder") Then
+                            Using objReader As New System.IO.StreamReader("c:\program files (x86)\solravo studios\web blocker\lists\userfolder")
+                                Do While objReader.Peek() <> -1
+                                    Dim files As String = objReader.ReadLine()
+                                    If files <> "" And files <> userfolder And files <> "All Users" And files <> "Default Users" Then
+                                        If Not File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeon") Then
+                                            File.Delete("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeoff")
+                                            Dim Lists1 As System.IO.StreamWriter
+                                            Lists1 = File.CreateText("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeon")
+                                            Lists1.Close()
+                                        End If
+                                    End If
+                                Loop
+                            End Using
+                        End If
+                        Dim Lists As System.IO.StreamWriter
+                        Lists = File.CreateText("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon1")
+                        Lists.Close()
+                    ElseIf File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon1") And File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon") Then
+                        If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder) Then
+                            If File.Exists("c:\windows\system32\drivers\etc\hosts") Then
+                                File.Copy("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder, "c:\windows\system32\drivers\etc\hosts", True)
+                            End If
+                        End If
+                        If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\userfolder") Then
+                            Using objReader As New System.IO.StreamReader("c:\program files (x86)\solravo studios\web blocker\lists\userfolder")
+                                Do While objReader.Peek() <> -1
+                                    Dim files As String = objReader.ReadLine()
+                                    If files <> "" And files <> userfolder And files <> "All Users" And files <> "Default Users" Then
+                                        If Not File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeon") Then
+                                            File.Delete("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeoff")
+                                            Dim Lists1 As System.IO.StreamWriter
+                                            Lists1 = File.CreateText("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeon")
+                                            Lists1.Close()
+                                        End If
+                                    End If
+                                Loop
+                            End Using
+                        End If
+                        If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon") Then
+                            File.Delete("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon")
+                        End If
+                        If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon1") Then
+                            File.Delete("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon1")
+                        End If
+                        Dim Lists As System.IO.StreamWriter
+                        Lists = File.CreateText("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeoff")
+                        Lists.Close()
+                    End If
+                    If File.Exists("c:\windows\system32\drivers\etc\proxy") Then
+                        Dim info As IO.FileInfo = My.Computer.FileSystem.GetFileInfo("c:\windows\system32\drivers\etc\proxy")
+                        If info.Length = 0 Then
+                            If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "proxy") Then
+                                File.Copy("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "proxy", "c:\windows\system32\drivers\etc\proxy", True)
+                            End If
                         End If
                     End If
                 End If
-            End If
-        Else
-            Dim j As String = ""
-            Dim query As String = "select * from Win32_ComputerSystem"
-            Dim search As New System.Management.ManagementObjectSearcher(query)
-            For Each mob As System.Management.ManagementObject In search.Get()
-                j = mob("username")
-                Exit For
-            Next
-            If j <> "" Then
-                Dim i As Integer = j.LastIndexOf("\")
-                Dim userfolder As String = j.Substring(i + 1)
-                If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon") And Not File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon1") Then
-                    If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder) Then
-                        If File.Exists("c:\windows\system32\drivers\etc\hosts") Then
-                            File.Delete("c:\windows\system32\drivers\etc\hosts")
-                            File.Copy("c:\program files\solravo studios\web blocker\lists\" & userfolder, "c:\windows\system32\drivers\etc\hosts")
-                        End If
-                    End If
-                    If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "proxy") Then
-                        File.Delete("c:\windows\system32\drivers\etc\proxy")
-                        File.Copy("c:\program files\solravo studios\web blocker\lists\" & userfolder & "proxy", "c:\windows\system32\drivers\etc\proxy")
-                    End If
-                    If File.Exists("c:\program files\solravo studios\web blocker\lists\userfolder") Then
-                        Dim objReader As New System.IO.StreamReader("c:\program files\solravo studios\web blocker\lists\userfolder")
-                        Do While objReader.Peek() <> -1
-                            Dim files As String = objReader.ReadLine()
-                            If files <> "" And files <> userfolder And files <> "All Users" And files <> "Default Users" Then
-                                If Not File.Exists("c:\program files\solravo studios\web blocker\lists\" & files & "changeon") Then
-                                    File.Delete("c:\program files\solravo studios\web blocker\lists\" & files & "changeoff")
-                                    Dim Lists1 As System.IO.StreamWriter
-                                    Lists1 = File.CreateText("c:\program files\solravo studios\web blocker\lists\" & files & "changeon")
-                                    Lists1.Close()
-                                End If
+            Else
+                Dim j As String = ""
+                Dim query As String = "select * from Win32_ComputerSystem"
+                Using search As New System.Management.ManagementObjectSearcher(query), found As System.Management.ManagementObjectCollection = search.Get()
+                    For Each mob As System.Management.ManagementObject In found
+                        j = mob("username")
+                        Exit For
+                    Next
+                End Using
+                If j <> "" Then
+                    Dim i As Integer = j.LastIndexOf("\")
+                    Dim userfolder As String = j.Substring(i + 1)
+                    If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon") And Not File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon1") Then
+                        If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder) Then
+                            If File.Exists("c:\windows\system32\drivers\etc\hosts") Then
+                                File.Copy("c:\program files\solravo studios\web blocker\lists\" & userfolder, "c:\windows\system32\drivers\etc\hosts", True)
                             End If
-                        Loop
-                        objReader.Close()
-                    End If
-                    Dim Lists As System.IO.StreamWriter
-                    Lists = File.CreateText("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon1")
-                    Lists.Close()
-                ElseIf File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon1") And File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon") Then
-                    If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder) Then
-                        If File.Exists("c:\windows\system32\drivers\etc\hosts") Then
-                            File.Delete("c:\windows\system32\drivers\etc\hosts")
-                            File.Copy("c:\program files\solravo studios\web blocker\lists\" & userfolder, "c:\windows\system32\drivers\etc\hosts")
                         End If
-                    End If
-                    If File.Exists("c:\program files\solravo studios\web blocker\lists\userfolder") Then
-                        Dim objReader As New System.IO.StreamReader("c:\program files\solravo studios\web blocker\lists\userfolder")
-                        Do While objReader.Peek() <> -1
-                            Dim files As String = objReader.ReadLine()
-                            If files <> "" And files <> userfolder And files <> "All Users" And files <> "Default Users" Then
-                                If Not File.Exists("c:\program files\solravo studios\web blocker\lists\" & files & "changeon") Then
-                                    File.Delete("c:\program files\solravo studios\web blocker\lists\" & files & "changeoff")
-                                    Dim Lists1 As System.IO.StreamWriter
-                                    Lists1 = File.CreateText("c:\program files\solravo studios\web blocker\lists\" & files & "changeon")
-                                    Lists1.Close()
-                                End If
-                            End If
-                        Loop
-                        objReader.Close()
-                    End If
-                    If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon") Then
-                        File.Delete("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon")
-                    End If
-                    If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon1") Then
-                        File.Delete("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon1")
-                    End If
-                    Dim Lists As System.IO.StreamWriter
-                    Lists = File.CreateText("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeoff")
-                    Lists.Close()
-                End If
-                If File.Exists("c:\windows\system32\drivers\etc\proxy") Then
-                    Dim info As IO.FileInfo = My.Computer.FileSystem.GetFileInfo("c:\windows\system32\drivers\etc\proxy")
-                    If info.Length = 0 Then
                         If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "proxy") Then
-                            File.Delete("c:\windows\system32\drivers\etc\proxy")
-                            File.Copy("c:\program files\solravo studios\web blocker\lists\" & userfolder & "proxy", "c:\windows\system32\drivers\etc\proxy")
+                            File.Copy("c:\program files\solravo studios\web blocker\lists\" & userfolder & "proxy", "c:\windows\system32\drivers\etc\proxy", True)
+                        End If
+                        If File.Exists("c:\program files\solravo studios\web blocker\lists\userfolder") Then
+                            Using objReader As New System.IO.StreamReader("c:\program files\solravo studios\web blocker\lists\userfolder")
+                                Do While objReader.Peek() <> -1
+                                    Dim files As String = objReader.ReadLine()
+                                    If files <> "" And files <> userfolder And files <> "All Users" And files <> "Default Users" Then
+                                        If Not File.Exists("c:\program files\solravo studios\web blocker\lists\" & files & "changeon") Then
+                                            File.Delete("c:\program files\solravo studios\web blocker\lists\" & files & "changeoff")
+                                            Dim Lists1 As System.IO.StreamWriter
+                                            Lists1 = File.CreateText("c:\program files\solravo studios\web blocker\lists\" & files & "changeon")
+                                            Lists1.Close()
+                                        End If
+                                    End If
+                                Loop
+                            End Using
+                        End If
+                        Dim Lists As System.IO.StreamWriter
+                        Lists = File.CreateText("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon1")
+                        Lists.Close()
+                    ElseIf File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon1") And File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon") Then
+                        If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder) Then
+                            If File.Exists("c:\windows\system32\drivers\etc\hosts") Then
+                                File.Copy("c:\program files\solravo studios\web blocker\lists\" & userfolder, "c:\windows\system32\drivers\etc\hosts", True)
+                            End If
+                        End If
+                        If File.Exists("c:\program files\solravo studios\web blocker\lists\userfolder") Then
+                            Using objReader As New System.IO.StreamReader("c:\program files\solravo studios\web blocker\lists\userfolder")
+                                Do While objReader.Peek() <> -1
+                                    Dim files As String = objReader.ReadLine()
+                                    If files <> "" And files <> userfolder And files <> "All Users" And files <> "Default Users" Then
+                                        If Not File.Exists("c:\program files\solravo studios\web blocker\lists\" & files & "changeon") Then
+                                            File.Delete("c:\program files\solravo studios\web blocker\lists\" & files & "changeoff")
+                                            Dim Lists1 As System.IO.StreamWriter
+                                            Lists1 = File.CreateText("c:\program files\solravo studios\web blocker\lists\" & files & "changeon")
+                                            Lists1.Close()
+                                        End If
+                                    End If
+                                Loop
+                            End Using
+                        End If
+                        If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon") Then
+                            File.Delete("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon")
+                        End If
+                        If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon1") Then
+                            File.Delete("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon1")
+                        End If
+                        Dim Lists As System.IO.StreamWriter
+                        Lists = File.CreateText("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeoff")
+                        Lists.Close()
+                    End If
+                    If File.Exists("c:\windows\system32\drivers\etc\proxy") Then
+                        Dim info As IO.FileInfo = My.Computer.FileSystem.GetFileInfo("c:\windows\system32\drivers\etc\proxy")
+                        If info.Length = 0 Then
+                            If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "proxy") Then
+                                File.Copy("c:\program files\solravo studios\web blocker\lists\" & userfolder & "proxy", "c:\windows\system32\drivers\etc\proxy", True)
+                            End If
                         End If
                     End If
                 End If
             End If
-        End If
+        Catch ex As IOException
+        End Try
     End Sub
 
     'This method stops the service.

@@ -98,18 +98,18 @@ Partial Public Class Form2
             ' created instead.
             If File.Exists("lists\" & str) Then
 
-                Dim fs As StreamReader = New StreamReader("lists\" & str)
                 ' The scratch file is overwritten on every selection, so its old contents never
                 ' carry over.
-                Dim fs2 As StreamWriter = File.CreateText("lists\listboxtemp.txt")
-                While fs.Peek <> -1
-                    line = fs.ReadLine()
-                    ' Every line must be at least 13 characters, because Remove(0, 13) strips
-                    ' the "203.0.113.10 " prefix and throws on shorter ones.
-                    fs2.WriteLine(line.Remove(0, 13))
-                End While
-                fs.Close()
-                fs2.Close()
+                Using fs As StreamReader = New StreamReader("lists\" & str), fs2 As StreamWriter = File.CreateText("lists\listboxtemp.txt")
+                    While fs.Peek <> -1
+                        line = fs.ReadLine()
+                        ' Remove(0, 13) strips the "203.0.113.10 " prefix. A shorter line, such as
+                        ' a blank one, holds no address and is skipped.
+                        If line.Length >= 13 Then
+                            fs2.WriteLine(line.Remove(0, 13))
+                        End If
+                    End While
+                End Using
 
                 Dim fs3 As StreamReader = New StreamReader("lists\listboxtemp.txt")
 

@@ -79,19 +79,17 @@ Partial Public Class Form2
             Dim selectedUser As String
             selectedUser = ListBox1.SelectedItem
 
-            Dim readFile As New StreamReader("lists\" & selectedUser)
-            Dim writeFile As StreamWriter
-            writeFile = File.CreateText("lists\" & "listboxtemp.txt")
-            Dim line As String
-            While readFile.Peek <> -1
-                line = readFile.ReadLine
-                If line.Length < 11 Then
-                Else
-                    writeFile.WriteLine(line.Remove(0, 13))
-                End If
-            End While
-            readFile.Close()
-            writeFile.Close()
+            Using readFile As New StreamReader("lists\" & selectedUser), writeFile As StreamWriter = File.CreateText("lists\" & "listboxtemp.txt")
+                Dim line As String
+                While readFile.Peek <> -1
+                    line = readFile.ReadLine
+                    ' A line shorter than the 13-character "203.0.113.10 " prefix holds no address.
+                    If line.Length < 13 Then
+                    Else
+                        writeFile.WriteLine(line.Remove(0, 13))
+                    End If
+                End While
+            End Using
 
             Dim listboxstreamR As New StreamReader("lists\" & "listboxtemp.txt")
             Dim listboxstreamW1 As String

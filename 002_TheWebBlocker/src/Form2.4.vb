@@ -767,6 +767,8 @@ Partial Public Class Form2
                                      SearchOption.TopDirectoryOnly)
                     Dim subdirectory As String
                     For Each subdirectory In subdirectoryEntries
+                        ' A folder without prefs.js holds none of the on branch's lines.
+                        If Not File.Exists("" & subdirectory & "\prefs.js") Then Continue For
                         ' A prefstemp.js left from an interrupted run is removed first. The
                         ' writers below append, so a leftover would otherwise be merged into the
                         ' new prefs.js.
@@ -776,9 +778,10 @@ Partial Public Class Form2
                         End If
                         ' prefs.js is filtered in two passes through prefstemp.js. Each pass drops
                         ' every line exactly equal to one of the two lines the on branch appends,
-                        ' and a line with other spacing or quoting is kept. prefstemp.js comes
-                        ' into being only when a line is kept, so prefs.js must keep at least one
-                        ' line for the File.Move below to find it.
+                        ' and a line with other spacing or quoting is kept. prefstemp.js is
+                        ' created empty before each pass, so File.Move finds it even when no line
+                        ' is kept.
+                        File.AppendAllText("" & subdirectory & "\prefstemp.js", "")
                         Dim sr As New StreamReader("" & subdirectory & "\" & "prefs.js")
                         Do While sr.Peek <> -1
                             Dim line As String = sr.ReadLine()
@@ -798,6 +801,7 @@ Partial Public Class Form2
                         File.Delete("" & subdirectory & "\prefs.js")
                         File.Move("" & subdirectory & "\prefstemp.js", "" & subdirectory & "\prefs.js")
                         'second file
+                        File.AppendAllText("" & subdirectory & "\prefstemp.js", "")
                         Dim sr2 As StreamReader = New StreamReader("" & subdirectory & "\prefs.js")
                         Do While sr2.Peek <> -1
                             Dim line2 As String = sr2.ReadLine()
@@ -814,66 +818,65 @@ Partial Public Class Form2
                         File.Delete("" & subdirectory & "\prefs.js")
                         File.Move("" & subdirectory & "\prefstemp.js", "" & subdirectory & "\prefs.js")
                     Next
-                    'chrome start''''
-
-                    Dim possdjsadhkasdkhaasd As Boolean = File.Exists("c:\documents and settings\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk") And (Not (Directory.Exists("c:\users\public")))
-
-                    ' This Chrome shortcut reset sits inside the Firefox profiles check. It runs
-                    ' only when the "Documents and Settings" Firefox profile folder exists for
-                    ' this user.
-                    If possdjsadhkasdkhaasd Then
-                        File.Delete("c:\documents and settings\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
-
-                        Dim wsh As New WshShell
-                        Dim wst As WshShortcut
-                        wst = wsh.CreateShortcut("c:\documents and settings\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
-                        ' With no Arguments set, the rebuilt shortcut starts Chrome without the
-                        ' flag the on branch added.
-                        wst.TargetPath = "C:\Documents and Settings\" & ListBox1.SelectedItem & "\Local Settings\Application Data\Google\Chrome\Application\chrome.exe"
-                        wst.IconLocation = "C:\Documents and Settings\" & ListBox1.SelectedItem & "\Local Settings\Application Data\Google\Chrome\Application\chrome.exe"
-                        wst.Save()
-                    End If
-                    Dim siodjasdij1 As Boolean = File.Exists("c:\documents and settings\" & ListBox1.SelectedItem & "\Start Menu\Programs\Google Chrome\Google Chrome.lnk") And (Not (Directory.Exists("c:\users\public")))
-
-                    If siodjasdij1 Then
-                        File.Delete("c:\documents and settings\" & ListBox1.SelectedItem & "\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
-
-                        Dim wsh As New WshShell
-                        Dim wst As WshShortcut
-                        wst = wsh.CreateShortcut("c:\documents and settings\" & ListBox1.SelectedItem & "\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
-                        wst.TargetPath = "C:\Documents and Settings\" & ListBox1.SelectedItem & "\Local Settings\Application Data\Google\Chrome\Application\chrome.exe"
-                        wst.IconLocation = "C:\Documents and Settings\" & ListBox1.SelectedItem & "\Local Settings\Application Data\Google\Chrome\Application\chrome.exe"
-                        wst.Save()
-                    End If
-
-                    '//////////////////////////////////////////////////////////////////////////////////////////////////
-                    Dim odishaosidfhj1 As Boolean = File.Exists("c:\users\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
-
-                    If odishaosidfhj1 Then
-                        File.Delete("c:\users\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
-
-                        Dim wsh As New WshShell
-                        Dim wst As WshShortcut
-                        wst = wsh.CreateShortcut("c:\users\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
-                        wst.TargetPath = "C:\users\" & ListBox1.SelectedItem & "\AppData\Local\Google\Chrome\Application\chrome.exe"
-                        wst.IconLocation = "C:\users\" & ListBox1.SelectedItem & "\AppData\Local\Google\Chrome\Application\chrome.exe"
-                        wst.Save()
-                    End If
-                    '////////////////////////////////////////////////////////////////////////////////////////////
-                    Dim sfhsdiofhsif As Boolean = File.Exists("c:\users\" & ListBox1.SelectedItem & "\AppData\Roaming\Microsoft\Windows\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
-
-                    If sfhsdiofhsif = True Then
-                        File.Delete("c:\users\" & ListBox1.SelectedItem & "\AppData\Roaming\Microsoft\Windows\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
-
-                        Dim wsh As New WshShell
-                        Dim wst As WshShortcut
-                        wst = wsh.CreateShortcut("c:\users\" & ListBox1.SelectedItem & "\AppData\Roaming\Microsoft\Windows\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
-                        wst.TargetPath = "C:\users\" & ListBox1.SelectedItem & "\AppData\Local\Google\Chrome\Application\chrome.exe"
-                        wst.IconLocation = "C:\users\" & ListBox1.SelectedItem & "\AppData\Local\Google\Chrome\Application\chrome.exe"
-                        wst.Save()
-                    End If
-                    'chrome end''''''''
                 End If
+                'chrome start''''
+
+                Dim possdjsadhkasdkhaasd As Boolean = File.Exists("c:\documents and settings\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk") And (Not (Directory.Exists("c:\users\public")))
+
+                ' The Chrome shortcut reset runs whether or not the user has a Firefox
+                ' profile folder.
+                If possdjsadhkasdkhaasd Then
+                    File.Delete("c:\documents and settings\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
+
+                    Dim wsh As New WshShell
+                    Dim wst As WshShortcut
+                    wst = wsh.CreateShortcut("c:\documents and settings\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
+                    ' With no Arguments set, the rebuilt shortcut starts Chrome without the
+                    ' flag the on branch added.
+                    wst.TargetPath = "C:\Documents and Settings\" & ListBox1.SelectedItem & "\Local Settings\Application Data\Google\Chrome\Application\chrome.exe"
+                    wst.IconLocation = "C:\Documents and Settings\" & ListBox1.SelectedItem & "\Local Settings\Application Data\Google\Chrome\Application\chrome.exe"
+                    wst.Save()
+                End If
+                Dim siodjasdij1 As Boolean = File.Exists("c:\documents and settings\" & ListBox1.SelectedItem & "\Start Menu\Programs\Google Chrome\Google Chrome.lnk") And (Not (Directory.Exists("c:\users\public")))
+
+                If siodjasdij1 Then
+                    File.Delete("c:\documents and settings\" & ListBox1.SelectedItem & "\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
+
+                    Dim wsh As New WshShell
+                    Dim wst As WshShortcut
+                    wst = wsh.CreateShortcut("c:\documents and settings\" & ListBox1.SelectedItem & "\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
+                    wst.TargetPath = "C:\Documents and Settings\" & ListBox1.SelectedItem & "\Local Settings\Application Data\Google\Chrome\Application\chrome.exe"
+                    wst.IconLocation = "C:\Documents and Settings\" & ListBox1.SelectedItem & "\Local Settings\Application Data\Google\Chrome\Application\chrome.exe"
+                    wst.Save()
+                End If
+
+                '//////////////////////////////////////////////////////////////////////////////////////////////////
+                Dim odishaosidfhj1 As Boolean = File.Exists("c:\users\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
+
+                If odishaosidfhj1 Then
+                    File.Delete("c:\users\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
+
+                    Dim wsh As New WshShell
+                    Dim wst As WshShortcut
+                    wst = wsh.CreateShortcut("c:\users\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
+                    wst.TargetPath = "C:\users\" & ListBox1.SelectedItem & "\AppData\Local\Google\Chrome\Application\chrome.exe"
+                    wst.IconLocation = "C:\users\" & ListBox1.SelectedItem & "\AppData\Local\Google\Chrome\Application\chrome.exe"
+                    wst.Save()
+                End If
+                '////////////////////////////////////////////////////////////////////////////////////////////
+                Dim sfhsdiofhsif As Boolean = File.Exists("c:\users\" & ListBox1.SelectedItem & "\AppData\Roaming\Microsoft\Windows\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
+
+                If sfhsdiofhsif = True Then
+                    File.Delete("c:\users\" & ListBox1.SelectedItem & "\AppData\Roaming\Microsoft\Windows\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
+
+                    Dim wsh As New WshShell
+                    Dim wst As WshShortcut
+                    wst = wsh.CreateShortcut("c:\users\" & ListBox1.SelectedItem & "\AppData\Roaming\Microsoft\Windows\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
+                    wst.TargetPath = "C:\users\" & ListBox1.SelectedItem & "\AppData\Local\Google\Chrome\Application\chrome.exe"
+                    wst.IconLocation = "C:\users\" & ListBox1.SelectedItem & "\AppData\Local\Google\Chrome\Application\chrome.exe"
+                    wst.Save()
+                End If
+                'chrome end''''''''
 
                 Form26.Show()
                 Form26.Label1.Text = "Internet Filter turned off for user: " & ListBox1.SelectedItem
@@ -927,6 +930,9 @@ Partial Public Class Form2
                 If lkjadslkj11 Then
                     File.Delete("lists\" & ListBox1.SelectedItem & "11")
                 End If
+                For Each category As String In {"13", "14", "15"}
+                    File.Delete("lists\" & ListBox1.SelectedItem & category)
+                Next
                 'delete categories end
                 CheckBox1.Checked = False
                 CheckBox2.Checked = False

@@ -37,7 +37,7 @@ Partial Public Class Form2
             File.Delete("c:\windows\system32\drivers\etc\proxy")
         End If
 
-        If File.Exists("lists\proxy") = True Then
+        If File.Exists("lists\proxy12") = True Then
             File.Copy("lists\proxy12", "c:\windows\system32\drivers\etc\proxy")
         End If
         Dim kp As ServiceProcess.ServiceController
@@ -107,11 +107,11 @@ Partial Public Class Form2
         Dim service13 As String
         Do While I < Services.Length
             If (Services(I).DisplayName = "Web Blocker Service URL") = True Then
-                setup = True
+                setup2 = True
             End If
             I = I + 1
         Loop
-        If setup = True Then
+        If setup2 = True Then
             kp13 = New ServiceController("Web Blocker Service URL")
             kp13.Refresh()
             service13 = kp13.Status.ToString
@@ -436,6 +436,7 @@ Partial Public Class Form2
 
                     End If
                 Next
+                Subkey2.Close()
             ElseIf (Directory.Exists("c:\users\public") = True) Then
 
 
@@ -469,9 +470,12 @@ Partial Public Class Form2
 
                     End If
                 Next
+                Subkey2.Close()
             End If
 
+            Sub2.Close()
         Next Keyy
+        Subkey.Close()
 
 
         ' These forms are shown on every load until the matching marker file exists in lists.
@@ -638,7 +642,10 @@ Partial Public Class Form2
         tmp2 = File.CreateText("lists\listboxtemp.txt")
         Do While tmp.Peek <> -1
             Dim temp1 As String = tmp.ReadLine
-            tmp2.WriteLine(temp1.Remove(0, 13))
+            ' A line shorter than the 13-character prefix holds no address and is skipped.
+            If temp1.Length >= 13 Then
+                tmp2.WriteLine(temp1.Remove(0, 13))
+            End If
         Loop
         tmp.Close()
         tmp2.Close()
