@@ -26,24 +26,24 @@ Partial Public Class Form2
         End If
         'browser code start
 
-        Dim str1 As String = "firefox"
-        Dim str2 As String = "iexplore"
-        Dim str3 As String = "chrome"
-        Dim str4 As String = "Safari"
+        Dim firefoxProcess As String = "firefox"
+        Dim ieProcess As String = "iexplore"
+        Dim chromeProcess As String = "chrome"
+        Dim safariProcess As String = "Safari"
         ' Process.GetProcesses lists processes from every session, so a browser left open by
         ' another logged-in user also blocks the change, as the message says. ProcessName never
         ' includes ".exe", which is why the bare names are compared. This check runs before any
         ' write because Firefox saves its preferences back to prefs.js and could undo the edits
         ' below.
         For Each pr As Process In Process.GetProcesses
-            If (pr.ProcessName = str1) Or (pr.ProcessName = str2) Or (pr.ProcessName = str3) Or (pr.ProcessName = str4) Then
+            If (pr.ProcessName = firefoxProcess) Or (pr.ProcessName = ieProcess) Or (pr.ProcessName = chromeProcess) Or (pr.ProcessName = safariProcess) Then
                 MsgBox("Please CLOSE your internet browser before applying the Content Filter and then reapply the Content Filter. The browser may take a few moments to unload even after you close the browser. This error may also occurr if another user is logged in with a web browser still open.")
                 If File.Exists("lists\cftemp") = False Then
-                    Dim ssw As StreamWriter
+                    Dim browserFlag As StreamWriter
                     ' The flag stays in place after this exit. The cftemp checks further down skip
                     ' both the on and off branches while it exists.
-                    ssw = File.CreateText("lists\cftemp")
-                    ssw.Close()
+                    browserFlag = File.CreateText("lists\cftemp")
+                    browserFlag.Close()
                 End If
                 ' Leaves on the first matching process. Nothing has been written for the user yet,
                 ' so a refused run changes no marker, preference or shortcut.
@@ -66,8 +66,8 @@ Partial Public Class Form2
                 Else
                     ' An empty category set is refused here, which guarantees that exactly one of
                     ' the fifteen combination blocks below matches.
-                    Dim alskdkjasdkljasdl As Boolean = ((CheckBox1.Checked = False) And (CheckBox2.Checked = False) And (CheckBox3.Checked = False) And (CheckBox4.Checked = False))
-                    If alskdkjasdkljasdl Then
+                    Dim noCategory As Boolean = ((CheckBox1.Checked = False) And (CheckBox2.Checked = False) And (CheckBox3.Checked = False) And (CheckBox4.Checked = False))
+                    If noCategory Then
                         MsgBox("You must check at least one category to apply the Content Filter.")
                     Else
 
@@ -106,7 +106,7 @@ Partial Public Class Form2
                             Dim subdirectory As String
                             For Each subdirectory In subdirectoryEntries
                                 Dim sw As New StreamWriter("" & subdirectory & "\" & "prefs.js", True)
-                                Dim qwoeiqwo2 As String = """"
+                                Dim quoteMark As String = """"
                                 ' These two lines must match, character for character, the strings
                                 ' the off branch compares against, because removal there matches
                                 ' whole lines exactly. Because the writer appends, repeated runs
@@ -114,17 +114,17 @@ Partial Public Class Form2
                                 ' network.proxy.type 2 makes Firefox use the auto-config URL on
                                 ' the line above. That URL is a fixed file under
                                 ' system32\drivers\etc, not the per-user proxy file under lists.
-                                sw.WriteLine("user_pref(" & qwoeiqwo2 & "network.proxy.autoconfig_url" & qwoeiqwo2 & ", " & qwoeiqwo2 & "file:///C:/Windows/system32/drivers/etc/proxy" & qwoeiqwo2 & ");")
-                                sw.WriteLine("user_pref(" & qwoeiqwo2 & "network.proxy.type" & qwoeiqwo2 & ", 2);")
+                                sw.WriteLine("user_pref(" & quoteMark & "network.proxy.autoconfig_url" & quoteMark & ", " & quoteMark & "file:///C:/Windows/system32/drivers/etc/proxy" & quoteMark & ");")
+                                sw.WriteLine("user_pref(" & quoteMark & "network.proxy.type" & quoteMark & ", 2);")
                                 sw.Close()
                             Next
 
                         End If
                         'end function 
                         '/////////////////////////////////////chrome//////////////////////////////////////////////// 
-                        Dim possdjsadhkasdkhaasd As Boolean = File.Exists("c:\documents and settings\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk") And (Not (Directory.Exists("c:\users\public")))
+                        Dim xpDesktopShortcut As Boolean = File.Exists("c:\documents and settings\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk") And (Not (Directory.Exists("c:\users\public")))
 
-                        If possdjsadhkasdkhaasd Then
+                        If xpDesktopShortcut Then
                             ' Deleting first means the saved shortcut carries only the target,
                             ' arguments and icon set here. Any other settings the old shortcut
                             ' held are gone.
@@ -141,9 +141,9 @@ Partial Public Class Form2
                             wst.IconLocation = "C:\Documents and Settings\" & ListBox1.SelectedItem & "\Local Settings\Application Data\Google\Chrome\Application\chrome.exe"
                             wst.Save()
                         End If
-                        Dim siodjasdij1 As Boolean = File.Exists("c:\documents and settings\" & ListBox1.SelectedItem & "\Start Menu\Programs\Google Chrome\Google Chrome.lnk") And (Not (Directory.Exists("c:\users\public")))
+                        Dim xpStartMenuShortcut As Boolean = File.Exists("c:\documents and settings\" & ListBox1.SelectedItem & "\Start Menu\Programs\Google Chrome\Google Chrome.lnk") And (Not (Directory.Exists("c:\users\public")))
 
-                        If siodjasdij1 Then
+                        If xpStartMenuShortcut Then
                             File.Delete("c:\documents and settings\" & ListBox1.SelectedItem & "\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
 
                             Dim wsh As New WshShell
@@ -255,12 +255,12 @@ Partial Public Class Form2
                         End If
                         '''''delete categories end
                         '1111111111111111111111111111111111//////////////////////////
-                        Dim alksjdlaksjnndsalknka11243 As Boolean = (CheckBox1.Checked And (CheckBox2.Checked And (CheckBox3.Checked And CheckBox4.Checked)))
-                        If alksjdlaksjnndsalknka11243 Then
-                            Dim dsfasf7 As StreamWriter
-                            dsfasf7 = File.CreateText("lists\" & ListBox1.SelectedItem & "0")
-                            dsfasf7.Close()
-                            Dim dasdasd1 As String = ListBox1.SelectedItem
+                        Dim allFour As Boolean = (CheckBox1.Checked And (CheckBox2.Checked And (CheckBox3.Checked And CheckBox4.Checked)))
+                        If allFour Then
+                            Dim markerFile As StreamWriter
+                            markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "0")
+                            markerFile.Close()
+                            Dim userName As String = ListBox1.SelectedItem
                             ' This holds because the file was created above, so the user's proxy
                             ' file is replaced with a fresh template copy before any site is
                             ' merged in. The delete comes first because File.Copy without
@@ -274,436 +274,436 @@ Partial Public Class Form2
                             ' The user's "sites" list must exist, or StreamReader throws after the
                             ' marker and template copy are already in place. An empty list leaves
                             ' the template unchanged.
-                            Dim c1 As StreamReader = New StreamReader("lists\" & dasdasd1 & "sites")
+                            Dim allowedSites As StreamReader = New StreamReader("lists\" & userName & "sites")
 
-                            Do While c1.Peek <> -1
-                                Dim fssywe As String = c1.ReadLine()
+                            Do While allowedSites.Peek <> -1
+                                Dim allowedSite As String = allowedSites.ReadLine()
 
                                 ' The whole proxy file is read and rewritten once per site line.
                                 ' After every pass the file on disk already holds all sites merged
                                 ' so far.
-                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & dasdasd1 & "proxy")
+                                Dim proxyText As String = File.ReadAllText("lists\" & userName & "proxy")
                                 ' Collapsing CRLF to LF before the split makes each line break
                                 ' give exactly one array element. Splitting on CR as well also
                                 ' breaks the text at any lone CR.
-                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+                                proxyText = proxyText.Replace(vbCrLf, vbLf)
 
-                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
-                                arr(164) = vbCrLf
+                                Dim proxyLines() As String = proxyText.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                proxyLines(164) = vbCrLf
                                 ' Each site line goes between double quotes verbatim. A line
                                 ' containing a quote or backslash changes the generated script,
                                 ' not just the string.
-                                arr(165) = "GoodDomains[i++] = " & Chr(34) & fssywe & Chr(34) & ";"
-                                File.WriteAllText("lists\" & dasdasd1 & "proxy", String.Join(vbCrLf, arr))
+                                proxyLines(165) = "GoodDomains[i++] = " & Chr(34) & allowedSite & Chr(34) & ";"
+                                File.WriteAllText("lists\" & userName & "proxy", String.Join(vbCrLf, proxyLines))
                             Loop
-                            c1.Close()
+                            allowedSites.Close()
 
                         End If
                         '2///////////////////////////////////////////////////////
-                        Dim alksjdlaksjnndsalknka112432 As Boolean = ((CheckBox1.Checked) And ((CheckBox2.Checked = False) And ((CheckBox3.Checked = False) And (CheckBox4.Checked = False))))
-                        If alksjdlaksjnndsalknka112432 Then
-                            Dim dsfasf7 As StreamWriter
-                            dsfasf7 = File.CreateText("lists\" & ListBox1.SelectedItem & "1")
-                            dsfasf7.Close()
-                            Dim dasdasd1 As String = ListBox1.SelectedItem
+                        Dim adultOnly As Boolean = ((CheckBox1.Checked) And ((CheckBox2.Checked = False) And ((CheckBox3.Checked = False) And (CheckBox4.Checked = False))))
+                        If adultOnly Then
+                            Dim markerFile As StreamWriter
+                            markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "1")
+                            markerFile.Close()
+                            Dim userName As String = ListBox1.SelectedItem
                             Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
                             If lksjdkajxe Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy1", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim c1 As StreamReader = New StreamReader("lists\" & dasdasd1 & "sites")
+                            Dim allowedSites As StreamReader = New StreamReader("lists\" & userName & "sites")
 
-                            Do While c1.Peek <> -1
-                                Dim fssywe As String = c1.ReadLine()
+                            Do While allowedSites.Peek <> -1
+                                Dim allowedSite As String = allowedSites.ReadLine()
 
-                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & dasdasd1 & "proxy")
-                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+                                Dim proxyText As String = File.ReadAllText("lists\" & userName & "proxy")
+                                proxyText = proxyText.Replace(vbCrLf, vbLf)
 
-                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
-                                arr(164) = vbCrLf
-                                arr(165) = "GoodDomains[i++] = " & Chr(34) & fssywe & Chr(34) & ";"
-                                File.WriteAllText("lists\" & dasdasd1 & "proxy", String.Join(vbCrLf, arr))
+                                Dim proxyLines() As String = proxyText.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                proxyLines(164) = vbCrLf
+                                proxyLines(165) = "GoodDomains[i++] = " & Chr(34) & allowedSite & Chr(34) & ";"
+                                File.WriteAllText("lists\" & userName & "proxy", String.Join(vbCrLf, proxyLines))
                             Loop
-                            c1.Close()
+                            allowedSites.Close()
 
                         End If
                         '3//////////////////////////////////////////////////////////////////////////////////
-                        Dim lkljskdjslkajsd2 As Boolean = ((CheckBox1.Checked) And ((CheckBox2.Checked) And ((CheckBox3.Checked = False) And (CheckBox4.Checked = False))))
-                        If lkljskdjslkajsd2 Then
-                            Dim dsfasf8 As StreamWriter
-                            dsfasf8 = File.CreateText("lists\" & ListBox1.SelectedItem & "2")
-                            dsfasf8.Close()
-                            Dim dssacaxzxz As String = ListBox1.SelectedItem
+                        Dim adultGambling As Boolean = ((CheckBox1.Checked) And ((CheckBox2.Checked) And ((CheckBox3.Checked = False) And (CheckBox4.Checked = False))))
+                        If adultGambling Then
+                            Dim markerFile As StreamWriter
+                            markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "2")
+                            markerFile.Close()
+                            Dim userName As String = ListBox1.SelectedItem
                             Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
                             If lksjdkajxe Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy2", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim d4 As StreamReader = New StreamReader("lists\" & dssacaxzxz & "sites")
+                            Dim allowedSites As StreamReader = New StreamReader("lists\" & userName & "sites")
 
-                            Do While d4.Peek <> -1
-                                Dim xzcxzc As String = d4.ReadLine()
+                            Do While allowedSites.Peek <> -1
+                                Dim allowedSite As String = allowedSites.ReadLine()
 
-                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & dssacaxzxz & "proxy")
-                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+                                Dim proxyText As String = File.ReadAllText("lists\" & userName & "proxy")
+                                proxyText = proxyText.Replace(vbCrLf, vbLf)
 
-                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
-                                arr(164) = vbCrLf
-                                arr(165) = "GoodDomains[i++] = " & Chr(34) & xzcxzc & Chr(34) & ";"
-                                File.WriteAllText("lists\" & dssacaxzxz & "proxy", String.Join(vbCrLf, arr))
+                                Dim proxyLines() As String = proxyText.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                proxyLines(164) = vbCrLf
+                                proxyLines(165) = "GoodDomains[i++] = " & Chr(34) & allowedSite & Chr(34) & ";"
+                                File.WriteAllText("lists\" & userName & "proxy", String.Join(vbCrLf, proxyLines))
                             Loop
-                            d4.Close()
+                            allowedSites.Close()
                         End If
                         '4/////////////////////////////////////////////////////////////////////////////////
 
 
-                        Dim llk9sdfsdf As Boolean = ((CheckBox1.Checked) And ((CheckBox2.Checked) And ((CheckBox3.Checked) And (CheckBox4.Checked = False))))
-                        If llk9sdfsdf = True Then
-                            Dim dsfasf9 As StreamWriter
-                            dsfasf9 = File.CreateText("lists\" & ListBox1.SelectedItem & "3")
-                            dsfasf9.Close()
-                            Dim xz23xz As String = ListBox1.SelectedItem
+                        Dim adultGamblingViolence As Boolean = ((CheckBox1.Checked) And ((CheckBox2.Checked) And ((CheckBox3.Checked) And (CheckBox4.Checked = False))))
+                        If adultGamblingViolence = True Then
+                            Dim markerFile As StreamWriter
+                            markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "3")
+                            markerFile.Close()
+                            Dim userName As String = ListBox1.SelectedItem
                             Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
                             If lksjdkajxe Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy3", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim vsd As StreamReader = New StreamReader("lists\" & xz23xz & "sites")
+                            Dim allowedSites As StreamReader = New StreamReader("lists\" & userName & "sites")
 
-                            Do While vsd.Peek <> -1
-                                Dim dg As String = vsd.ReadLine()
+                            Do While allowedSites.Peek <> -1
+                                Dim allowedSite As String = allowedSites.ReadLine()
 
-                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & xz23xz & "proxy")
-                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+                                Dim proxyText As String = File.ReadAllText("lists\" & userName & "proxy")
+                                proxyText = proxyText.Replace(vbCrLf, vbLf)
 
-                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
-                                arr(164) = vbCrLf
-                                arr(165) = "GoodDomains[i++] = " & Chr(34) & dg & Chr(34) & ";"
-                                File.WriteAllText("lists\" & xz23xz & "proxy", String.Join(vbCrLf, arr))
+                                Dim proxyLines() As String = proxyText.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                proxyLines(164) = vbCrLf
+                                proxyLines(165) = "GoodDomains[i++] = " & Chr(34) & allowedSite & Chr(34) & ";"
+                                File.WriteAllText("lists\" & userName & "proxy", String.Join(vbCrLf, proxyLines))
                             Loop
-                            vsd.Close()
+                            allowedSites.Close()
                         End If
                         '5//////////////////////////////////////////////////////////////////////////////////////////////
 
-                        Dim sklaj3 As Boolean = ((CheckBox1.Checked) And (((CheckBox2.Checked = False) And (CheckBox3.Checked) And (CheckBox4.Checked = False))))
-                        If sklaj3 Then
-                            Dim dsfasf10 As StreamWriter
-                            dsfasf10 = File.CreateText("lists\" & ListBox1.SelectedItem & "4")
-                            dsfasf10.Close()
-                            Dim zz234 As String = ListBox1.SelectedItem
+                        Dim adultViolence As Boolean = ((CheckBox1.Checked) And (((CheckBox2.Checked = False) And (CheckBox3.Checked) And (CheckBox4.Checked = False))))
+                        If adultViolence Then
+                            Dim markerFile As StreamWriter
+                            markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "4")
+                            markerFile.Close()
+                            Dim userName As String = ListBox1.SelectedItem
                             Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
                             If lksjdkajxe Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy4", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim ze As StreamReader = New StreamReader("lists\" & zz234 & "sites")
+                            Dim allowedSites As StreamReader = New StreamReader("lists\" & userName & "sites")
 
-                            Do While ze.Peek <> -1
-                                Dim zlssf As String = ze.ReadLine()
+                            Do While allowedSites.Peek <> -1
+                                Dim allowedSite As String = allowedSites.ReadLine()
 
-                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & zz234 & "proxy")
-                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+                                Dim proxyText As String = File.ReadAllText("lists\" & userName & "proxy")
+                                proxyText = proxyText.Replace(vbCrLf, vbLf)
 
-                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
-                                arr(164) = vbCrLf
-                                arr(165) = "GoodDomains[i++] = " & Chr(34) & zlssf & Chr(34) & ";"
-                                File.WriteAllText("lists\" & zz234 & "proxy", String.Join(vbCrLf, arr))
+                                Dim proxyLines() As String = proxyText.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                proxyLines(164) = vbCrLf
+                                proxyLines(165) = "GoodDomains[i++] = " & Chr(34) & allowedSite & Chr(34) & ";"
+                                File.WriteAllText("lists\" & userName & "proxy", String.Join(vbCrLf, proxyLines))
                             Loop
-                            ze.Close()
+                            allowedSites.Close()
                         End If
                         '6//////////////////////////////////////////////////////////////////////////
-                        Dim abc4 As Boolean = ((CheckBox1.Checked) And ((CheckBox2.Checked = False) And ((CheckBox3.Checked = False) And (CheckBox4.Checked))))
-                        If abc4 Then
-                            Dim dsfasf11 As StreamWriter
-                            dsfasf11 = File.CreateText("lists\" & ListBox1.SelectedItem & "5")
-                            dsfasf11.Close()
-                            Dim x23eee As String = ListBox1.SelectedItem
+                        Dim adultDrugs As Boolean = ((CheckBox1.Checked) And ((CheckBox2.Checked = False) And ((CheckBox3.Checked = False) And (CheckBox4.Checked))))
+                        If adultDrugs Then
+                            Dim markerFile As StreamWriter
+                            markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "5")
+                            markerFile.Close()
+                            Dim userName As String = ListBox1.SelectedItem
                             Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
                             If lksjdkajxe Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy5", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim zxczzxc As StreamReader = New StreamReader("lists\" & x23eee & "sites")
+                            Dim allowedSites As StreamReader = New StreamReader("lists\" & userName & "sites")
 
-                            Do While zxczzxc.Peek <> -1
-                                Dim feqqe As String = zxczzxc.ReadLine()
+                            Do While allowedSites.Peek <> -1
+                                Dim allowedSite As String = allowedSites.ReadLine()
 
-                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & x23eee & "proxy")
-                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+                                Dim proxyText As String = File.ReadAllText("lists\" & userName & "proxy")
+                                proxyText = proxyText.Replace(vbCrLf, vbLf)
 
-                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
-                                arr(164) = vbCrLf
-                                arr(165) = "GoodDomains[i++] = " & Chr(34) & feqqe & Chr(34) & ";"
-                                File.WriteAllText("lists\" & x23eee & "proxy", String.Join(vbCrLf, arr))
+                                Dim proxyLines() As String = proxyText.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                proxyLines(164) = vbCrLf
+                                proxyLines(165) = "GoodDomains[i++] = " & Chr(34) & allowedSite & Chr(34) & ";"
+                                File.WriteAllText("lists\" & userName & "proxy", String.Join(vbCrLf, proxyLines))
                             Loop
-                            zxczzxc.Close()
+                            allowedSites.Close()
 
                         End If
                         '7/////////////////////////////////////////////////////////////////////////////
-                        Dim xxx4 As Boolean = ((CheckBox1.Checked = False) And ((CheckBox2.Checked) And ((CheckBox3.Checked = False) And (CheckBox4.Checked = False))))
-                        If xxx4 Then
-                            Dim dsfasf12 As StreamWriter
-                            dsfasf12 = File.CreateText("lists\" & ListBox1.SelectedItem & "6")
-                            dsfasf12.Close()
-                            Dim eeeee As String = ListBox1.SelectedItem
+                        Dim gamblingOnly As Boolean = ((CheckBox1.Checked = False) And ((CheckBox2.Checked) And ((CheckBox3.Checked = False) And (CheckBox4.Checked = False))))
+                        If gamblingOnly Then
+                            Dim markerFile As StreamWriter
+                            markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "6")
+                            markerFile.Close()
+                            Dim userName As String = ListBox1.SelectedItem
                             Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
                             If lksjdkajxe Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy6", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim zzzzz As StreamReader = New StreamReader("lists\" & eeeee & "sites")
+                            Dim allowedSites As StreamReader = New StreamReader("lists\" & userName & "sites")
 
-                            Do While zzzzz.Peek <> -1
-                                Dim zzzz1 As String = zzzzz.ReadLine()
+                            Do While allowedSites.Peek <> -1
+                                Dim allowedSite As String = allowedSites.ReadLine()
 
-                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & eeeee & "proxy")
-                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+                                Dim proxyText As String = File.ReadAllText("lists\" & userName & "proxy")
+                                proxyText = proxyText.Replace(vbCrLf, vbLf)
 
-                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
-                                arr(164) = vbCrLf
-                                arr(165) = "GoodDomains[i++] = " & Chr(34) & zzzz1 & Chr(34) & ";"
-                                File.WriteAllText("lists\" & eeeee & "proxy", String.Join(vbCrLf, arr))
+                                Dim proxyLines() As String = proxyText.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                proxyLines(164) = vbCrLf
+                                proxyLines(165) = "GoodDomains[i++] = " & Chr(34) & allowedSite & Chr(34) & ";"
+                                File.WriteAllText("lists\" & userName & "proxy", String.Join(vbCrLf, proxyLines))
                             Loop
-                            zzzzz.Close()
+                            allowedSites.Close()
 
                         End If
                         '8///////////////////////////////////////////////////////////////////////////////////////
-                        Dim zzzz12 As Boolean = ((CheckBox1.Checked = False) And ((CheckBox2.Checked) And ((CheckBox3.Checked) And (CheckBox4.Checked = False))))
-                        If zzzz12 Then
-                            Dim dsfasf13844 As StreamWriter
-                            dsfasf13844 = File.CreateText("lists\" & ListBox1.SelectedItem & "7")
-                            dsfasf13844.Close()
-                            Dim zazakz As String = ListBox1.SelectedItem
+                        Dim gamblingViolence As Boolean = ((CheckBox1.Checked = False) And ((CheckBox2.Checked) And ((CheckBox3.Checked) And (CheckBox4.Checked = False))))
+                        If gamblingViolence Then
+                            Dim markerFile As StreamWriter
+                            markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "7")
+                            markerFile.Close()
+                            Dim userName As String = ListBox1.SelectedItem
                             Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
                             If lksjdkajxe Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy7", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim zxczxc As StreamReader = New StreamReader("lists\" & zazakz & "sites")
+                            Dim allowedSites As StreamReader = New StreamReader("lists\" & userName & "sites")
 
-                            Do While zxczxc.Peek <> -1
-                                Dim zxc11 As String = zxczxc.ReadLine()
+                            Do While allowedSites.Peek <> -1
+                                Dim allowedSite As String = allowedSites.ReadLine()
 
-                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & zazakz & "proxy")
-                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+                                Dim proxyText As String = File.ReadAllText("lists\" & userName & "proxy")
+                                proxyText = proxyText.Replace(vbCrLf, vbLf)
 
-                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
-                                arr(164) = vbCrLf
-                                arr(165) = "GoodDomains[i++] = " & Chr(34) & zxc11 & Chr(34) & ";"
-                                File.WriteAllText("lists\" & zazakz & "proxy", String.Join(vbCrLf, arr))
+                                Dim proxyLines() As String = proxyText.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                proxyLines(164) = vbCrLf
+                                proxyLines(165) = "GoodDomains[i++] = " & Chr(34) & allowedSite & Chr(34) & ";"
+                                File.WriteAllText("lists\" & userName & "proxy", String.Join(vbCrLf, proxyLines))
                             Loop
-                            zxczxc.Close()
+                            allowedSites.Close()
                         End If
                         '9////////////////////////////////////////////////////////////////////////////
-                        Dim s23w9 As Boolean = ((CheckBox1.Checked = False) And ((CheckBox2.Checked) And ((CheckBox3.Checked = False) And (CheckBox4.Checked))))
-                        If s23w9 Then
-                            Dim dsfasf13848 As StreamWriter
-                            dsfasf13848 = File.CreateText("lists\" & ListBox1.SelectedItem & "8")
-                            dsfasf13848.Close()
-                            Dim c23zxc As String = ListBox1.SelectedItem
+                        Dim gamblingDrugs As Boolean = ((CheckBox1.Checked = False) And ((CheckBox2.Checked) And ((CheckBox3.Checked = False) And (CheckBox4.Checked))))
+                        If gamblingDrugs Then
+                            Dim markerFile As StreamWriter
+                            markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "8")
+                            markerFile.Close()
+                            Dim userName As String = ListBox1.SelectedItem
                             Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
                             If lksjdkajxe Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy8", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim xzwwsad As StreamReader = New StreamReader("lists\" & c23zxc & "sites")
+                            Dim allowedSites As StreamReader = New StreamReader("lists\" & userName & "sites")
 
-                            Do While xzwwsad.Peek <> -1
-                                Dim zzzz111 As String = xzwwsad.ReadLine()
+                            Do While allowedSites.Peek <> -1
+                                Dim allowedSite As String = allowedSites.ReadLine()
 
-                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & c23zxc & "proxy")
-                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+                                Dim proxyText As String = File.ReadAllText("lists\" & userName & "proxy")
+                                proxyText = proxyText.Replace(vbCrLf, vbLf)
 
-                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
-                                arr(164) = vbCrLf
-                                arr(165) = "GoodDomains[i++] = " & Chr(34) & zzzz111 & Chr(34) & ";"
-                                File.WriteAllText("lists\" & c23zxc & "proxy", String.Join(vbCrLf, arr))
+                                Dim proxyLines() As String = proxyText.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                proxyLines(164) = vbCrLf
+                                proxyLines(165) = "GoodDomains[i++] = " & Chr(34) & allowedSite & Chr(34) & ";"
+                                File.WriteAllText("lists\" & userName & "proxy", String.Join(vbCrLf, proxyLines))
                             Loop
-                            xzwwsad.Close()
+                            allowedSites.Close()
 
                         End If
                         'a////////////////////////////////////////////////
-                        Dim sd328 As Boolean = ((CheckBox1.Checked = False) And ((CheckBox2.Checked = False) And ((CheckBox3.Checked) And (CheckBox4.Checked = False))))
-                        If sd328 Then
-                            Dim dsfasf138 As StreamWriter
-                            dsfasf138 = File.CreateText("lists\" & ListBox1.SelectedItem & "9")
-                            dsfasf138.Close()
-                            Dim shygy As String = ListBox1.SelectedItem
+                        Dim violenceOnly As Boolean = ((CheckBox1.Checked = False) And ((CheckBox2.Checked = False) And ((CheckBox3.Checked) And (CheckBox4.Checked = False))))
+                        If violenceOnly Then
+                            Dim markerFile As StreamWriter
+                            markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "9")
+                            markerFile.Close()
+                            Dim userName As String = ListBox1.SelectedItem
                             Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
                             If lksjdkajxe Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy9", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim poooy As StreamReader = New StreamReader("lists\" & shygy & "sites")
+                            Dim allowedSites As StreamReader = New StreamReader("lists\" & userName & "sites")
 
-                            Do While poooy.Peek <> -1
-                                Dim xbhgy As String = poooy.ReadLine()
+                            Do While allowedSites.Peek <> -1
+                                Dim allowedSite As String = allowedSites.ReadLine()
 
-                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & shygy & "proxy")
-                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+                                Dim proxyText As String = File.ReadAllText("lists\" & userName & "proxy")
+                                proxyText = proxyText.Replace(vbCrLf, vbLf)
 
-                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
-                                arr(164) = vbCrLf
-                                arr(165) = "GoodDomains[i++] = " & Chr(34) & xbhgy & Chr(34) & ";"
-                                File.WriteAllText("lists\" & shygy & "proxy", String.Join(vbCrLf, arr))
+                                Dim proxyLines() As String = proxyText.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                proxyLines(164) = vbCrLf
+                                proxyLines(165) = "GoodDomains[i++] = " & Chr(34) & allowedSite & Chr(34) & ";"
+                                File.WriteAllText("lists\" & userName & "proxy", String.Join(vbCrLf, proxyLines))
                             Loop
-                            poooy.Close()
+                            allowedSites.Close()
 
                         End If
                         'b////////////////////////////////////////////////////////////////////////////////
-                        Dim sd328ff8 As Boolean = ((CheckBox1.Checked = False) And ((CheckBox2.Checked = False) And ((CheckBox3.Checked) And (CheckBox4.Checked))))
-                        If sd328ff8 Then
-                            Dim dsfasf13fh8 As StreamWriter
-                            dsfasf13fh8 = File.CreateText("lists\" & ListBox1.SelectedItem & "10")
-                            dsfasf13fh8.Close()
-                            Dim shygldjhy As String = ListBox1.SelectedItem
+                        Dim violenceDrugs As Boolean = ((CheckBox1.Checked = False) And ((CheckBox2.Checked = False) And ((CheckBox3.Checked) And (CheckBox4.Checked))))
+                        If violenceDrugs Then
+                            Dim markerFile As StreamWriter
+                            markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "10")
+                            markerFile.Close()
+                            Dim userName As String = ListBox1.SelectedItem
                             Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
                             If lksjdkajxe Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy10", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim dlgfjhk As StreamReader = New StreamReader("lists\" & shygldjhy & "sites")
+                            Dim allowedSites As StreamReader = New StreamReader("lists\" & userName & "sites")
 
-                            Do While dlgfjhk.Peek <> -1
-                                Dim dfsgjh As String = dlgfjhk.ReadLine()
+                            Do While allowedSites.Peek <> -1
+                                Dim allowedSite As String = allowedSites.ReadLine()
 
-                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & shygldjhy & "proxy")
-                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+                                Dim proxyText As String = File.ReadAllText("lists\" & userName & "proxy")
+                                proxyText = proxyText.Replace(vbCrLf, vbLf)
 
-                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
-                                arr(164) = vbCrLf
-                                arr(165) = "GoodDomains[i++] = " & Chr(34) & dfsgjh & Chr(34) & ";"
-                                File.WriteAllText("lists\" & shygldjhy & "proxy", String.Join(vbCrLf, arr))
+                                Dim proxyLines() As String = proxyText.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                proxyLines(164) = vbCrLf
+                                proxyLines(165) = "GoodDomains[i++] = " & Chr(34) & allowedSite & Chr(34) & ";"
+                                File.WriteAllText("lists\" & userName & "proxy", String.Join(vbCrLf, proxyLines))
                             Loop
-                            dlgfjhk.Close()
+                            allowedSites.Close()
 
                         End If
                         'c/////////////////////////////////////////////////////////////////////////
-                        Dim sd328gg As Boolean = ((CheckBox1.Checked = False) And ((CheckBox2.Checked = False) And ((CheckBox3.Checked = False) And (CheckBox4.Checked))))
-                        If sd328gg Then
-                            Dim dsfasf13yt As StreamWriter
-                            dsfasf13yt = File.CreateText("lists\" & ListBox1.SelectedItem & "11")
-                            dsfasf13yt.Close()
-                            Dim wewe As String = ListBox1.SelectedItem
+                        Dim drugsOnly As Boolean = ((CheckBox1.Checked = False) And ((CheckBox2.Checked = False) And ((CheckBox3.Checked = False) And (CheckBox4.Checked))))
+                        If drugsOnly Then
+                            Dim markerFile As StreamWriter
+                            markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "11")
+                            markerFile.Close()
+                            Dim userName As String = ListBox1.SelectedItem
                             Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
                             If lksjdkajxe Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy11", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim jkjk As StreamReader = New StreamReader("lists\" & wewe & "sites")
+                            Dim allowedSites As StreamReader = New StreamReader("lists\" & userName & "sites")
 
-                            Do While jkjk.Peek <> -1
-                                Dim ghgg As String = jkjk.ReadLine()
+                            Do While allowedSites.Peek <> -1
+                                Dim allowedSite As String = allowedSites.ReadLine()
 
-                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & wewe & "proxy")
-                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+                                Dim proxyText As String = File.ReadAllText("lists\" & userName & "proxy")
+                                proxyText = proxyText.Replace(vbCrLf, vbLf)
 
-                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
-                                arr(164) = vbCrLf
-                                arr(165) = "GoodDomains[i++] = " & Chr(34) & ghgg & Chr(34) & ";"
-                                File.WriteAllText("lists\" & wewe & "proxy", String.Join(vbCrLf, arr))
+                                Dim proxyLines() As String = proxyText.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                proxyLines(164) = vbCrLf
+                                proxyLines(165) = "GoodDomains[i++] = " & Chr(34) & allowedSite & Chr(34) & ";"
+                                File.WriteAllText("lists\" & userName & "proxy", String.Join(vbCrLf, proxyLines))
                             Loop
-                            jkjk.Close()
+                            allowedSites.Close()
 
                         End If
                         '13/////////////////////////////////////////////////////////////////////////////////////////////////
-                        Dim fug3 As Boolean = (CheckBox1.Checked And (CheckBox2.Checked And ((CheckBox3.Checked = False) And (CheckBox4.Checked))))
-                        If fug3 Then
-                            Dim dsfasf1323414 As StreamWriter
-                            dsfasf1323414 = File.CreateText("lists\" & ListBox1.SelectedItem & "13")
-                            dsfasf1323414.Close()
-                            Dim zxzx As String = ListBox1.SelectedItem
+                        Dim adultGamblingDrugs As Boolean = (CheckBox1.Checked And (CheckBox2.Checked And ((CheckBox3.Checked = False) And (CheckBox4.Checked))))
+                        If adultGamblingDrugs Then
+                            Dim markerFile As StreamWriter
+                            markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "13")
+                            markerFile.Close()
+                            Dim userName As String = ListBox1.SelectedItem
                             Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
                             If lksjdkajxe Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy13", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim asdasd1 As StreamReader = New StreamReader("lists\" & zxzx & "sites")
+                            Dim allowedSites As StreamReader = New StreamReader("lists\" & userName & "sites")
 
-                            Do While asdasd1.Peek <> -1
-                                Dim asddd1 As String = asdasd1.ReadLine()
+                            Do While allowedSites.Peek <> -1
+                                Dim allowedSite As String = allowedSites.ReadLine()
 
-                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & zxzx & "proxy")
-                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+                                Dim proxyText As String = File.ReadAllText("lists\" & userName & "proxy")
+                                proxyText = proxyText.Replace(vbCrLf, vbLf)
 
-                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
-                                arr(164) = vbCrLf
-                                arr(165) = "GoodDomains[i++] = " & Chr(34) & asddd1 & Chr(34) & ";"
-                                File.WriteAllText("lists\" & zxzx & "proxy", String.Join(vbCrLf, arr))
+                                Dim proxyLines() As String = proxyText.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                proxyLines(164) = vbCrLf
+                                proxyLines(165) = "GoodDomains[i++] = " & Chr(34) & allowedSite & Chr(34) & ";"
+                                File.WriteAllText("lists\" & userName & "proxy", String.Join(vbCrLf, proxyLines))
                             Loop
-                            asdasd1.Close()
+                            allowedSites.Close()
 
                         End If
 
                         '14 ///////////////////////////////////////////////////////////////////////
-                        Dim ewe As Boolean = (CheckBox1.Checked And ((CheckBox2.Checked = False) And (CheckBox3.Checked And CheckBox4.Checked)))
-                        If ewe Then
-                            Dim dsfasf56678634 As StreamWriter
-                            dsfasf56678634 = File.CreateText("lists\" & ListBox1.SelectedItem & "14")
-                            dsfasf56678634.Close()
-                            Dim qweqwe As String = ListBox1.SelectedItem
+                        Dim adultViolenceDrugs As Boolean = (CheckBox1.Checked And ((CheckBox2.Checked = False) And (CheckBox3.Checked And CheckBox4.Checked)))
+                        If adultViolenceDrugs Then
+                            Dim markerFile As StreamWriter
+                            markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "14")
+                            markerFile.Close()
+                            Dim userName As String = ListBox1.SelectedItem
                             Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
                             If lksjdkajxe Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy14", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim zxczxczxc As StreamReader = New StreamReader("lists\" & qweqwe & "sites")
+                            Dim allowedSites As StreamReader = New StreamReader("lists\" & userName & "sites")
 
-                            Do While zxczxczxc.Peek <> -1
-                                Dim liuuf As String = zxczxczxc.ReadLine()
+                            Do While allowedSites.Peek <> -1
+                                Dim allowedSite As String = allowedSites.ReadLine()
 
-                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & qweqwe & "proxy")
-                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+                                Dim proxyText As String = File.ReadAllText("lists\" & userName & "proxy")
+                                proxyText = proxyText.Replace(vbCrLf, vbLf)
 
-                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
-                                arr(164) = vbCrLf
-                                arr(165) = "GoodDomains[i++] = " & Chr(34) & liuuf & Chr(34) & ";"
-                                File.WriteAllText("lists\" & qweqwe & "proxy", String.Join(vbCrLf, arr))
+                                Dim proxyLines() As String = proxyText.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                proxyLines(164) = vbCrLf
+                                proxyLines(165) = "GoodDomains[i++] = " & Chr(34) & allowedSite & Chr(34) & ";"
+                                File.WriteAllText("lists\" & userName & "proxy", String.Join(vbCrLf, proxyLines))
                             Loop
-                            zxczxczxc.Close()
+                            allowedSites.Close()
 
                         End If
 
                         '15//////////////////////////////////////////
-                        Dim qwewwww0 As Boolean = ((CheckBox1.Checked = False) And (CheckBox2.Checked And (CheckBox3.Checked And CheckBox4.Checked)))
-                        If qwewwww0 Then
-                            Dim dsfasf66666666 As StreamWriter
-                            dsfasf66666666 = File.CreateText("lists\" & ListBox1.SelectedItem & "15")
-                            dsfasf66666666.Close()
-                            Dim vrcwtw As String = ListBox1.SelectedItem
+                        Dim gamblingViolenceDrugs As Boolean = ((CheckBox1.Checked = False) And (CheckBox2.Checked And (CheckBox3.Checked And CheckBox4.Checked)))
+                        If gamblingViolenceDrugs Then
+                            Dim markerFile As StreamWriter
+                            markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "15")
+                            markerFile.Close()
+                            Dim userName As String = ListBox1.SelectedItem
                             Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
                             If lksjdkajxe Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy15", "lists\" & ListBox1.SelectedItem & "proxy")
                             End If
-                            Dim zcxzczxc As StreamReader = New StreamReader("lists\" & vrcwtw & "sites")
+                            Dim allowedSites As StreamReader = New StreamReader("lists\" & userName & "sites")
 
-                            Do While zcxzczxc.Peek <> -1
-                                Dim sfsfds As String = zcxzczxc.ReadLine()
+                            Do While allowedSites.Peek <> -1
+                                Dim allowedSite As String = allowedSites.ReadLine()
 
-                                Dim strQuoteComparisonProxy As String = File.ReadAllText("lists\" & vrcwtw & "proxy")
-                                strQuoteComparisonProxy = strQuoteComparisonProxy.Replace(vbCrLf, vbLf)
+                                Dim proxyText As String = File.ReadAllText("lists\" & userName & "proxy")
+                                proxyText = proxyText.Replace(vbCrLf, vbLf)
 
-                                Dim arr() As String = strQuoteComparisonProxy.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
-                                arr(164) = vbCrLf
-                                arr(165) = "GoodDomains[i++] = " & Chr(34) & sfsfds & Chr(34) & ";"
-                                File.WriteAllText("lists\" & vrcwtw & "proxy", String.Join(vbCrLf, arr))
+                                Dim proxyLines() As String = proxyText.Split(New Char() {ControlChars.Lf, ControlChars.Cr})
+                                proxyLines(164) = vbCrLf
+                                proxyLines(165) = "GoodDomains[i++] = " & Chr(34) & allowedSite & Chr(34) & ";"
+                                File.WriteAllText("lists\" & userName & "proxy", String.Join(vbCrLf, proxyLines))
                             Loop
-                            zcxzczxc.Close()
+                            allowedSites.Close()
                         End If
                     End If
 
@@ -785,8 +785,8 @@ Partial Public Class Form2
                         Dim sr As New StreamReader("" & subdirectory & "\" & "prefs.js")
                         Do While sr.Peek <> -1
                             Dim line As String = sr.ReadLine()
-                            Dim qwoeiqwo2 As String = """"
-                            If line = "user_pref(" & qwoeiqwo2 & "network.proxy.autoconfig_url" & qwoeiqwo2 & ", " & qwoeiqwo2 & "file:///C:/Windows/system32/drivers/etc/proxy" & qwoeiqwo2 & ");" Then
+                            Dim quoteMark As String = """"
+                            If line = "user_pref(" & quoteMark & "network.proxy.autoconfig_url" & quoteMark & ", " & quoteMark & "file:///C:/Windows/system32/drivers/etc/proxy" & quoteMark & ");" Then
                                 'don't write
                             Else
                                 Dim sw As New StreamWriter("" & subdirectory & "\prefstemp.js", True)
@@ -805,8 +805,8 @@ Partial Public Class Form2
                         Dim sr2 As StreamReader = New StreamReader("" & subdirectory & "\prefs.js")
                         Do While sr2.Peek <> -1
                             Dim line2 As String = sr2.ReadLine()
-                            Dim qwoeiqwo2 As String = """"
-                            If line2 = "user_pref(" & qwoeiqwo2 & "network.proxy.type" & qwoeiqwo2 & ", 2);" Then
+                            Dim quoteMark As String = """"
+                            If line2 = "user_pref(" & quoteMark & "network.proxy.type" & quoteMark & ", 2);" Then
                                 'dont write
                             Else
                                 Dim sw As New StreamWriter("" & subdirectory & "\prefstemp.js", True)
@@ -821,11 +821,11 @@ Partial Public Class Form2
                 End If
                 'chrome start''''
 
-                Dim possdjsadhkasdkhaasd As Boolean = File.Exists("c:\documents and settings\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk") And (Not (Directory.Exists("c:\users\public")))
+                Dim xpDesktopShortcut As Boolean = File.Exists("c:\documents and settings\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk") And (Not (Directory.Exists("c:\users\public")))
 
                 ' The Chrome shortcut reset runs whether or not the user has a Firefox
                 ' profile folder.
-                If possdjsadhkasdkhaasd Then
+                If xpDesktopShortcut Then
                     File.Delete("c:\documents and settings\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
 
                     Dim wsh As New WshShell
@@ -837,9 +837,9 @@ Partial Public Class Form2
                     wst.IconLocation = "C:\Documents and Settings\" & ListBox1.SelectedItem & "\Local Settings\Application Data\Google\Chrome\Application\chrome.exe"
                     wst.Save()
                 End If
-                Dim siodjasdij1 As Boolean = File.Exists("c:\documents and settings\" & ListBox1.SelectedItem & "\Start Menu\Programs\Google Chrome\Google Chrome.lnk") And (Not (Directory.Exists("c:\users\public")))
+                Dim xpStartMenuShortcut As Boolean = File.Exists("c:\documents and settings\" & ListBox1.SelectedItem & "\Start Menu\Programs\Google Chrome\Google Chrome.lnk") And (Not (Directory.Exists("c:\users\public")))
 
-                If siodjasdij1 Then
+                If xpStartMenuShortcut Then
                     File.Delete("c:\documents and settings\" & ListBox1.SelectedItem & "\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
 
                     Dim wsh As New WshShell
