@@ -13,15 +13,13 @@ Partial Public Class Form2
     Private Sub Button6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button6.Click
         ' A user with the "allsiteson" marker is in White List Only mode. The handler stops here
         ' for either radio button, before any browser check or file change.
-        Dim alskdjlkjdsa As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "allsiteson")
-        If alskdjlkjdsa Then
+        If File.Exists("lists\" & ListBox1.SelectedItem & "allsiteson") Then
             MsgBox(ListBox1.SelectedItem & "'s 'White List Only' option is on. Content Filtering is not needed.")
             Exit Sub
         End If
         ' cftemp flags that a browser was found running. Clearing it first makes each click start
         ' unflagged, so a flag left by an earlier refusal does not block this run.
-        Dim alskdlkalskdj2 As Boolean = File.Exists("lists\cftemp")
-        If alskdlkalskdj2 Then
+        If File.Exists("lists\cftemp") Then
             File.Delete("lists\cftemp")
         End If
         'browser code start
@@ -53,15 +51,14 @@ Partial Public Class Form2
         Next pr
 
         'browser code end
-        Dim asdbkjadlkjsdl As Boolean = File.Exists("lists\cftemp")
-        If asdbkjadlkjsdl Then
+        If File.Exists("lists\cftemp") Then
         Else
             If RadioButton1.Checked = True Then
                 ' SelectedItem is an Object and is Nothing when nothing is selected. Visual
                 ' Basic's late-bound comparison treats Nothing as an empty string, so this test
                 ' catches no selection as well as an empty entry.
-                Dim aasllkjlkjl As Boolean = (ListBox1.SelectedItem = "")
-                If aasllkjlkjl Then
+                Dim noUser As Boolean = (ListBox1.SelectedItem = "")
+                If noUser Then
                     MsgBox("Please select a user name.")
                 Else
                     ' An empty category set is refused here, which guarantees that exactly one of
@@ -79,25 +76,22 @@ Partial Public Class Form2
                         ' happen on a user's first run.
                         sw2 = New StreamWriter("lists\" & ListBox1.SelectedItem & "proxy", True)
                         sw2.Close()
-                        Dim alsdkjlkajsdlkj As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "unload")
-                        If alsdkjlkajsdlkj Then
+                        If File.Exists("lists\" & ListBox1.SelectedItem & "unload") Then
                             File.Delete("lists\" & ListBox1.SelectedItem & "unload")
                         End If
                         ' Swaps the "contentoff" marker for "contenton". Appending empty text
                         ' creates the marker when it is missing and leaves it unchanged when it
                         ' exists. The repeat below is therefore harmless, and the user always ends
                         ' with "contenton".
-                        Dim asklkjadws As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "contentoff")
-                        If asklkjadws Then
+                        If File.Exists("lists\" & ListBox1.SelectedItem & "contentoff") Then
                             File.Delete("lists\" & ListBox1.SelectedItem & "contentoff")
                             File.AppendAllText("lists\" & ListBox1.SelectedItem & "contenton", "")
                         End If
                         File.AppendAllText("lists\" & ListBox1.SelectedItem & "contenton", "")
                         'begin function
-                        Dim oqweiopq3 As Boolean = Directory.Exists("C:\Documents and Settings\" & ListBox1.SelectedItem & "\Application Data\Mozilla\Firefox\Profiles\")
                         ' Only the profile root under "Documents and Settings" is searched. A
                         ' Firefox profile stored anywhere else gets no proxy settings.
-                        If oqweiopq3 Then
+                        If Directory.Exists("C:\Documents and Settings\" & ListBox1.SelectedItem & "\Application Data\Mozilla\Firefox\Profiles\") Then
                             ' Every top-level folder under Profiles is treated as a profile. A
                             ' folder without prefs.js gets a new one holding only these two lines,
                             ' because the writer opens in append mode.
@@ -156,9 +150,8 @@ Partial Public Class Form2
                         End If
 
                         '//////////////////////////////////////////////////////////////////////////////////////////////////
-                        Dim odishaosidfhj1 As Boolean = File.Exists("c:\users\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
 
-                        If odishaosidfhj1 Then
+                        If File.Exists("c:\users\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk") Then
                             File.Delete("c:\users\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
 
                             Dim wsh As New WshShell
@@ -171,9 +164,8 @@ Partial Public Class Form2
                         End If
 
                         '////////////////////////////////////////////////////////////////////////////////////////////
-                        Dim sfhsdiofhsif As Boolean = File.Exists("c:\users\" & ListBox1.SelectedItem & "\AppData\Roaming\Microsoft\Windows\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
 
-                        If sfhsdiofhsif = True Then
+                        If File.Exists("c:\users\" & ListBox1.SelectedItem & "\AppData\Roaming\Microsoft\Windows\Start Menu\Programs\Google Chrome\Google Chrome.lnk") Then
                             File.Delete("c:\users\" & ListBox1.SelectedItem & "\AppData\Roaming\Microsoft\Windows\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
 
                             Dim wsh As New WshShell
@@ -190,67 +182,52 @@ Partial Public Class Form2
                         Form25.Label1.Text = "Internet Filter turned on for user: " & ListBox1.SelectedItem & ". DO NOT OPEN YOUR BROWSER FOR 20 SECONDS! HIT OKAY FOR CHANGES TO BE MADE!"
                         Label20.Text = "Content filtering is ON for " & ListBox1.SelectedItem
                         '''''delete categories
-                        Dim lkjadslkj0 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "0")
                         ' Clears any category marker left from a previous run, so only the one
                         ' created below remains. There is no marker 12; the numbers in use are 0
                         ' to 11 and 13 to 15.
-                        If lkjadslkj0 Then
+                        If File.Exists("lists\" & ListBox1.SelectedItem & "0") Then
                             File.Delete("lists\" & ListBox1.SelectedItem & "0")
                         End If
-                        Dim lkjadslkj1 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "1")
-                        If lkjadslkj1 Then
+                        If File.Exists("lists\" & ListBox1.SelectedItem & "1") Then
                             File.Delete("lists\" & ListBox1.SelectedItem & "1")
                         End If
-                        Dim lkjadslkj2 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "2")
-                        If lkjadslkj2 Then
+                        If File.Exists("lists\" & ListBox1.SelectedItem & "2") Then
                             File.Delete("lists\" & ListBox1.SelectedItem & "2")
                         End If
-                        Dim lkjadslkj3 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "3")
-                        If lkjadslkj3 Then
+                        If File.Exists("lists\" & ListBox1.SelectedItem & "3") Then
                             File.Delete("lists\" & ListBox1.SelectedItem & "3")
                         End If
-                        Dim lkjadslkj4 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "4")
-                        If lkjadslkj4 Then
+                        If File.Exists("lists\" & ListBox1.SelectedItem & "4") Then
                             File.Delete("lists\" & ListBox1.SelectedItem & "4")
                         End If
-                        Dim lkjadslkj5 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "5")
-                        If lkjadslkj5 Then
+                        If File.Exists("lists\" & ListBox1.SelectedItem & "5") Then
                             File.Delete("lists\" & ListBox1.SelectedItem & "5")
                         End If
-                        Dim lkjadslkj6 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "6")
-                        If lkjadslkj6 Then
+                        If File.Exists("lists\" & ListBox1.SelectedItem & "6") Then
                             File.Delete("lists\" & ListBox1.SelectedItem & "6")
                         End If
-                        Dim lkjadslkj7 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "7")
-                        If lkjadslkj7 Then
+                        If File.Exists("lists\" & ListBox1.SelectedItem & "7") Then
                             File.Delete("lists\" & ListBox1.SelectedItem & "7")
                         End If
-                        Dim lkjadslkj8 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "8")
-                        If lkjadslkj8 Then
+                        If File.Exists("lists\" & ListBox1.SelectedItem & "8") Then
                             File.Delete("lists\" & ListBox1.SelectedItem & "8")
                         End If
-                        Dim lkjadslkj9 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "9")
-                        If lkjadslkj9 Then
+                        If File.Exists("lists\" & ListBox1.SelectedItem & "9") Then
                             File.Delete("lists\" & ListBox1.SelectedItem & "9")
                         End If
-                        Dim lkjadslkj10 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "10")
-                        If lkjadslkj10 Then
+                        If File.Exists("lists\" & ListBox1.SelectedItem & "10") Then
                             File.Delete("lists\" & ListBox1.SelectedItem & "10")
                         End If
-                        Dim lkjadslkj11 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "11")
-                        If lkjadslkj11 Then
+                        If File.Exists("lists\" & ListBox1.SelectedItem & "11") Then
                             File.Delete("lists\" & ListBox1.SelectedItem & "11")
                         End If
-                        Dim lkjadslkj13 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "13")
-                        If lkjadslkj13 Then
+                        If File.Exists("lists\" & ListBox1.SelectedItem & "13") Then
                             File.Delete("lists\" & ListBox1.SelectedItem & "13")
                         End If
-                        Dim lkjadslkj14 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "14")
-                        If lkjadslkj14 Then
+                        If File.Exists("lists\" & ListBox1.SelectedItem & "14") Then
                             File.Delete("lists\" & ListBox1.SelectedItem & "14")
                         End If
-                        Dim lkjadslkj15 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "15")
-                        If lkjadslkj15 Then
+                        If File.Exists("lists\" & ListBox1.SelectedItem & "15") Then
                             File.Delete("lists\" & ListBox1.SelectedItem & "15")
                         End If
                         '''''delete categories end
@@ -265,8 +242,7 @@ Partial Public Class Form2
                             ' file is replaced with a fresh template copy before any site is
                             ' merged in. The delete comes first because File.Copy without
                             ' overwrite fails when the target exists.
-                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
-                            If lksjdkajxe Then
+                            If File.Exists("lists\" & ListBox1.SelectedItem & "proxy") Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy", "lists\" & ListBox1.SelectedItem & "proxy")
@@ -306,8 +282,7 @@ Partial Public Class Form2
                             markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "1")
                             markerFile.Close()
                             Dim userName As String = ListBox1.SelectedItem
-                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
-                            If lksjdkajxe Then
+                            If File.Exists("lists\" & ListBox1.SelectedItem & "proxy") Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy1", "lists\" & ListBox1.SelectedItem & "proxy")
@@ -335,8 +310,7 @@ Partial Public Class Form2
                             markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "2")
                             markerFile.Close()
                             Dim userName As String = ListBox1.SelectedItem
-                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
-                            If lksjdkajxe Then
+                            If File.Exists("lists\" & ListBox1.SelectedItem & "proxy") Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy2", "lists\" & ListBox1.SelectedItem & "proxy")
@@ -365,8 +339,7 @@ Partial Public Class Form2
                             markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "3")
                             markerFile.Close()
                             Dim userName As String = ListBox1.SelectedItem
-                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
-                            If lksjdkajxe Then
+                            If File.Exists("lists\" & ListBox1.SelectedItem & "proxy") Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy3", "lists\" & ListBox1.SelectedItem & "proxy")
@@ -394,8 +367,7 @@ Partial Public Class Form2
                             markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "4")
                             markerFile.Close()
                             Dim userName As String = ListBox1.SelectedItem
-                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
-                            If lksjdkajxe Then
+                            If File.Exists("lists\" & ListBox1.SelectedItem & "proxy") Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy4", "lists\" & ListBox1.SelectedItem & "proxy")
@@ -422,8 +394,7 @@ Partial Public Class Form2
                             markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "5")
                             markerFile.Close()
                             Dim userName As String = ListBox1.SelectedItem
-                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
-                            If lksjdkajxe Then
+                            If File.Exists("lists\" & ListBox1.SelectedItem & "proxy") Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy5", "lists\" & ListBox1.SelectedItem & "proxy")
@@ -451,8 +422,7 @@ Partial Public Class Form2
                             markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "6")
                             markerFile.Close()
                             Dim userName As String = ListBox1.SelectedItem
-                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
-                            If lksjdkajxe Then
+                            If File.Exists("lists\" & ListBox1.SelectedItem & "proxy") Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy6", "lists\" & ListBox1.SelectedItem & "proxy")
@@ -480,8 +450,7 @@ Partial Public Class Form2
                             markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "7")
                             markerFile.Close()
                             Dim userName As String = ListBox1.SelectedItem
-                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
-                            If lksjdkajxe Then
+                            If File.Exists("lists\" & ListBox1.SelectedItem & "proxy") Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy7", "lists\" & ListBox1.SelectedItem & "proxy")
@@ -508,8 +477,7 @@ Partial Public Class Form2
                             markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "8")
                             markerFile.Close()
                             Dim userName As String = ListBox1.SelectedItem
-                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
-                            If lksjdkajxe Then
+                            If File.Exists("lists\" & ListBox1.SelectedItem & "proxy") Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy8", "lists\" & ListBox1.SelectedItem & "proxy")
@@ -537,8 +505,7 @@ Partial Public Class Form2
                             markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "9")
                             markerFile.Close()
                             Dim userName As String = ListBox1.SelectedItem
-                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
-                            If lksjdkajxe Then
+                            If File.Exists("lists\" & ListBox1.SelectedItem & "proxy") Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy9", "lists\" & ListBox1.SelectedItem & "proxy")
@@ -566,8 +533,7 @@ Partial Public Class Form2
                             markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "10")
                             markerFile.Close()
                             Dim userName As String = ListBox1.SelectedItem
-                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
-                            If lksjdkajxe Then
+                            If File.Exists("lists\" & ListBox1.SelectedItem & "proxy") Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy10", "lists\" & ListBox1.SelectedItem & "proxy")
@@ -595,8 +561,7 @@ Partial Public Class Form2
                             markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "11")
                             markerFile.Close()
                             Dim userName As String = ListBox1.SelectedItem
-                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
-                            If lksjdkajxe Then
+                            If File.Exists("lists\" & ListBox1.SelectedItem & "proxy") Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy11", "lists\" & ListBox1.SelectedItem & "proxy")
@@ -624,8 +589,7 @@ Partial Public Class Form2
                             markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "13")
                             markerFile.Close()
                             Dim userName As String = ListBox1.SelectedItem
-                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
-                            If lksjdkajxe Then
+                            If File.Exists("lists\" & ListBox1.SelectedItem & "proxy") Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy13", "lists\" & ListBox1.SelectedItem & "proxy")
@@ -654,8 +618,7 @@ Partial Public Class Form2
                             markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "14")
                             markerFile.Close()
                             Dim userName As String = ListBox1.SelectedItem
-                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
-                            If lksjdkajxe Then
+                            If File.Exists("lists\" & ListBox1.SelectedItem & "proxy") Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy14", "lists\" & ListBox1.SelectedItem & "proxy")
@@ -684,8 +647,7 @@ Partial Public Class Form2
                             markerFile = File.CreateText("lists\" & ListBox1.SelectedItem & "15")
                             markerFile.Close()
                             Dim userName As String = ListBox1.SelectedItem
-                            Dim lksjdkajxe As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
-                            If lksjdkajxe Then
+                            If File.Exists("lists\" & ListBox1.SelectedItem & "proxy") Then
                                 File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
 
                                 File.Copy("lists\proxy15", "lists\" & ListBox1.SelectedItem & "proxy")
@@ -712,57 +674,49 @@ Partial Public Class Form2
         End If
         ' When cftemp exists, the off branch is skipped as well, matching the check before the on
         ' branch.
-        Dim sdfsdfferr88 As Boolean = File.Exists("lists\cftemp")
-        If sdfsdfferr88 Then
+        If File.Exists("lists\cftemp") Then
             Exit Sub
         End If
         ' The off branch restores the blank template, swaps the markers back, removes the two
         ' Firefox lines the on branch added, and rebuilds the Chrome shortcuts without arguments.
         If RadioButton2.Checked = True Then
-            Dim aasllkjlkjl As Boolean = (ListBox1.SelectedItem = "")
-            If aasllkjlkjl Then
+            Dim noUser As Boolean = (ListBox1.SelectedItem = "")
+            If noUser Then
                 MsgBox("Please select a user name.")
             Else
 
                 ' As in the on branch, the blank template is copied only over an existing per-user
                 ' proxy file. A user who was never filtered gets none.
-                Dim tyui As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "proxy")
-                If tyui Then
+                If File.Exists("lists\" & ListBox1.SelectedItem & "proxy") Then
                     File.Delete("lists\" & ListBox1.SelectedItem & "proxy")
                     File.Copy("lists\blankproxy", "lists\" & ListBox1.SelectedItem & "proxy")
                 End If
                 ' Both "load" and "unload" markers are removed here; the on branch removes only
                 ' "unload".
-                Dim zxcv As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "load")
-                If zxcv Then
+                If File.Exists("lists\" & ListBox1.SelectedItem & "load") Then
                     File.Delete("lists\" & ListBox1.SelectedItem & "load")
                 End If
-                Dim vbnm As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "unload")
-                If vbnm Then
+                If File.Exists("lists\" & ListBox1.SelectedItem & "unload") Then
                     File.Delete("lists\" & ListBox1.SelectedItem & "unload")
                 End If
                 ' A "changeoff" marker becomes "changeon". When there is no "changeoff", neither
                 ' marker is touched.
-                Dim esda As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "changeoff")
-                If esda Then
+                If File.Exists("lists\" & ListBox1.SelectedItem & "changeoff") Then
                     File.Delete("lists\" & ListBox1.SelectedItem & "changeoff")
-                    Dim alskdja12 As Boolean = (Not (File.Exists("lists\" & ListBox1.SelectedItem & "changeon")))
-                    If alskdja12 Then
+                    If Not File.Exists("lists\" & ListBox1.SelectedItem & "changeon") Then
                         Dim sw As StreamWriter
                         sw = File.CreateText("lists\" & ListBox1.SelectedItem & "changeon")
                         sw.Close()
                     End If
                 End If
-                Dim lkjsd As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "contenton")
-                If lkjsd Then
+                If File.Exists("lists\" & ListBox1.SelectedItem & "contenton") Then
                     File.Delete("lists\" & ListBox1.SelectedItem & "contenton")
                 End If
                 ' Appending empty text creates "contentoff" if it is missing. The user is left
                 ' with "contentoff" and no "contenton".
                 File.AppendAllText("lists\" & ListBox1.SelectedItem & "contentoff", "")
                 'content filter off function
-                Dim oiwer As Boolean = Directory.Exists("C:\Documents and Settings\" & ListBox1.SelectedItem & "\Application Data\Mozilla\Firefox\Profiles\")
-                If oiwer Then
+                If Directory.Exists("C:\Documents and Settings\" & ListBox1.SelectedItem & "\Application Data\Mozilla\Firefox\Profiles\") Then
                     Dim subdirectoryEntries As String() = Directory.GetDirectories("C:\Documents and Settings\" & ListBox1.SelectedItem & "\Application Data\Mozilla\Firefox\Profiles\", "*.*", _
                                      SearchOption.TopDirectoryOnly)
                     Dim subdirectory As String
@@ -772,8 +726,7 @@ Partial Public Class Form2
                         ' A prefstemp.js left from an interrupted run is removed first. The
                         ' writers below append, so a leftover would otherwise be merged into the
                         ' new prefs.js.
-                        Dim asdkljsadlkjsdl As Boolean = File.Exists("" & subdirectory & "\prefstemp.js")
-                        If asdkljsadlkjsdl Then
+                        If File.Exists("" & subdirectory & "\prefstemp.js") Then
                             File.Delete("" & subdirectory & "\prefstemp.js")
                         End If
                         ' prefs.js is filtered in two passes through prefstemp.js. Each pass drops
@@ -851,9 +804,8 @@ Partial Public Class Form2
                 End If
 
                 '//////////////////////////////////////////////////////////////////////////////////////////////////
-                Dim odishaosidfhj1 As Boolean = File.Exists("c:\users\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
 
-                If odishaosidfhj1 Then
+                If File.Exists("c:\users\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk") Then
                     File.Delete("c:\users\" & ListBox1.SelectedItem & "\desktop\Google Chrome.lnk")
 
                     Dim wsh As New WshShell
@@ -864,9 +816,8 @@ Partial Public Class Form2
                     wst.Save()
                 End If
                 '////////////////////////////////////////////////////////////////////////////////////////////
-                Dim sfhsdiofhsif As Boolean = File.Exists("c:\users\" & ListBox1.SelectedItem & "\AppData\Roaming\Microsoft\Windows\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
 
-                If sfhsdiofhsif = True Then
+                If File.Exists("c:\users\" & ListBox1.SelectedItem & "\AppData\Roaming\Microsoft\Windows\Start Menu\Programs\Google Chrome\Google Chrome.lnk") Then
                     File.Delete("c:\users\" & ListBox1.SelectedItem & "\AppData\Roaming\Microsoft\Windows\Start Menu\Programs\Google Chrome\Google Chrome.lnk")
 
                     Dim wsh As New WshShell
@@ -882,52 +833,40 @@ Partial Public Class Form2
                 Form26.Label1.Text = "Internet Filter turned off for user: " & ListBox1.SelectedItem
                 Label20.Text = "Content filtering is OFF for " & ListBox1.SelectedItem & ". DO NOT OPEN YOUR BROWSER FOR 20 SECONDS! HIT OKAY FOR CHANGES TO BE MADE!"
                 'delete categories
-                Dim lkjadslkj0 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "0")
-                If lkjadslkj0 Then
+                If File.Exists("lists\" & ListBox1.SelectedItem & "0") Then
                     File.Delete("lists\" & ListBox1.SelectedItem & "0")
                 End If
-                Dim lkjadslkj1 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "1")
-                If lkjadslkj1 Then
+                If File.Exists("lists\" & ListBox1.SelectedItem & "1") Then
                     File.Delete("lists\" & ListBox1.SelectedItem & "1")
                 End If
-                Dim lkjadslkj2 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "2")
-                If lkjadslkj2 Then
+                If File.Exists("lists\" & ListBox1.SelectedItem & "2") Then
                     File.Delete("lists\" & ListBox1.SelectedItem & "2")
                 End If
-                Dim lkjadslkj3 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "3")
-                If lkjadslkj3 Then
+                If File.Exists("lists\" & ListBox1.SelectedItem & "3") Then
                     File.Delete("lists\" & ListBox1.SelectedItem & "3")
                 End If
-                Dim lkjadslkj4 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "4")
-                If lkjadslkj4 Then
+                If File.Exists("lists\" & ListBox1.SelectedItem & "4") Then
                     File.Delete("lists\" & ListBox1.SelectedItem & "4")
                 End If
-                Dim lkjadslkj5 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "5")
-                If lkjadslkj5 Then
+                If File.Exists("lists\" & ListBox1.SelectedItem & "5") Then
                     File.Delete("lists\" & ListBox1.SelectedItem & "5")
                 End If
-                Dim lkjadslkj6 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "6")
-                If lkjadslkj6 Then
+                If File.Exists("lists\" & ListBox1.SelectedItem & "6") Then
                     File.Delete("lists\" & ListBox1.SelectedItem & "6")
                 End If
-                Dim lkjadslkj7 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "7")
-                If lkjadslkj7 Then
+                If File.Exists("lists\" & ListBox1.SelectedItem & "7") Then
                     File.Delete("lists\" & ListBox1.SelectedItem & "7")
                 End If
-                Dim lkjadslkj8 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "8")
-                If lkjadslkj8 Then
+                If File.Exists("lists\" & ListBox1.SelectedItem & "8") Then
                     File.Delete("lists\" & ListBox1.SelectedItem & "8")
                 End If
-                Dim lkjadslkj9 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "9")
-                If lkjadslkj9 Then
+                If File.Exists("lists\" & ListBox1.SelectedItem & "9") Then
                     File.Delete("lists\" & ListBox1.SelectedItem & "9")
                 End If
-                Dim lkjadslkj10 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "10")
-                If lkjadslkj10 Then
+                If File.Exists("lists\" & ListBox1.SelectedItem & "10") Then
                     File.Delete("lists\" & ListBox1.SelectedItem & "10")
                 End If
-                Dim lkjadslkj11 As Boolean = File.Exists("lists\" & ListBox1.SelectedItem & "11")
-                If lkjadslkj11 Then
+                If File.Exists("lists\" & ListBox1.SelectedItem & "11") Then
                     File.Delete("lists\" & ListBox1.SelectedItem & "11")
                 End If
                 For Each category As String In {"13", "14", "15"}
