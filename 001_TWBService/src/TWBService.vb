@@ -30,17 +30,17 @@ Public Class TWBService
         ' the next tick tries the same copy again.
         Try
             If Directory.Exists("c:\program files (x86)\solravo studios") = True Then
-                Dim j As String = ""
+                Dim accountName As String = ""
                 Dim query As String = "select * from Win32_ComputerSystem"
                 Using search As New System.Management.ManagementObjectSearcher(query), found As System.Management.ManagementObjectCollection = search.Get()
                     For Each mob As System.Management.ManagementObject In found
-                        j = mob("username")
+                        accountName = mob("username")
                         Exit For
                     Next
                 End Using
-                If j <> "" Then
-                    Dim i As Integer = j.LastIndexOf("\")
-                    Dim userfolder As String = j.Substring(i + 1)
+                If accountName <> "" Then
+                    Dim i As Integer = accountName.LastIndexOf("\")
+                    Dim userfolder As String = accountName.Substring(i + 1)
                     If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon") And Not File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon1") Then
                         If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder) Then
                             If File.Exists("c:\windows\system32\drivers\etc\hosts") Then
@@ -57,17 +57,17 @@ Public Class TWBService
                                     If files <> "" And files <> userfolder And files <> "All Users" And files <> "Default Users" Then
                                         If Not File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeon") Then
                                             File.Delete("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeoff")
-                                            Dim Lists1 As System.IO.StreamWriter
-                                            Lists1 = File.CreateText("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeon")
-                                            Lists1.Close()
+                                            Dim otherMarker As System.IO.StreamWriter
+                                            otherMarker = File.CreateText("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeon")
+                                            otherMarker.Close()
                                         End If
                                     End If
                                 Loop
                             End Using
                         End If
-                        Dim Lists As System.IO.StreamWriter
-                        Lists = File.CreateText("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon1")
-                        Lists.Close()
+                        Dim markerFile As System.IO.StreamWriter
+                        markerFile = File.CreateText("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon1")
+                        markerFile.Close()
                     ElseIf File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon1") And File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon") Then
                         If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder) Then
                             If File.Exists("c:\windows\system32\drivers\etc\hosts") Then
@@ -81,9 +81,9 @@ Public Class TWBService
                                     If files <> "" And files <> userfolder And files <> "All Users" And files <> "Default Users" Then
                                         If Not File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeon") Then
                                             File.Delete("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeoff")
-                                            Dim Lists1 As System.IO.StreamWriter
-                                            Lists1 = File.CreateText("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeon")
-                                            Lists1.Close()
+                                            Dim otherMarker As System.IO.StreamWriter
+                                            otherMarker = File.CreateText("c:\program files (x86)\solravo studios\web blocker\lists\" & files & "changeon")
+                                            otherMarker.Close()
                                         End If
                                     End If
                                 Loop
@@ -95,9 +95,9 @@ Public Class TWBService
                         If File.Exists("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon1") Then
                             File.Delete("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeon1")
                         End If
-                        Dim Lists As System.IO.StreamWriter
-                        Lists = File.CreateText("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeoff")
-                        Lists.Close()
+                        Dim markerFile As System.IO.StreamWriter
+                        markerFile = File.CreateText("c:\program files (x86)\solravo studios\web blocker\lists\" & userfolder & "changeoff")
+                        markerFile.Close()
                     End If
                     If File.Exists("c:\windows\system32\drivers\etc\proxy") Then
                         Dim info As IO.FileInfo = My.Computer.FileSystem.GetFileInfo("c:\windows\system32\drivers\etc\proxy")
@@ -109,17 +109,17 @@ Public Class TWBService
                     End If
                 End If
             Else
-                Dim j As String = ""
+                Dim accountName As String = ""
                 Dim query As String = "select * from Win32_ComputerSystem"
                 Using search As New System.Management.ManagementObjectSearcher(query), found As System.Management.ManagementObjectCollection = search.Get()
                     For Each mob As System.Management.ManagementObject In found
-                        j = mob("username")
+                        accountName = mob("username")
                         Exit For
                     Next
                 End Using
-                If j <> "" Then
-                    Dim i As Integer = j.LastIndexOf("\")
-                    Dim userfolder As String = j.Substring(i + 1)
+                If accountName <> "" Then
+                    Dim i As Integer = accountName.LastIndexOf("\")
+                    Dim userfolder As String = accountName.Substring(i + 1)
                     If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon") And Not File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon1") Then
                         If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder) Then
                             If File.Exists("c:\windows\system32\drivers\etc\hosts") Then
@@ -136,17 +136,17 @@ Public Class TWBService
                                     If files <> "" And files <> userfolder And files <> "All Users" And files <> "Default Users" Then
                                         If Not File.Exists("c:\program files\solravo studios\web blocker\lists\" & files & "changeon") Then
                                             File.Delete("c:\program files\solravo studios\web blocker\lists\" & files & "changeoff")
-                                            Dim Lists1 As System.IO.StreamWriter
-                                            Lists1 = File.CreateText("c:\program files\solravo studios\web blocker\lists\" & files & "changeon")
-                                            Lists1.Close()
+                                            Dim otherMarker As System.IO.StreamWriter
+                                            otherMarker = File.CreateText("c:\program files\solravo studios\web blocker\lists\" & files & "changeon")
+                                            otherMarker.Close()
                                         End If
                                     End If
                                 Loop
                             End Using
                         End If
-                        Dim Lists As System.IO.StreamWriter
-                        Lists = File.CreateText("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon1")
-                        Lists.Close()
+                        Dim markerFile As System.IO.StreamWriter
+                        markerFile = File.CreateText("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon1")
+                        markerFile.Close()
                     ElseIf File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon1") And File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon") Then
                         If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder) Then
                             If File.Exists("c:\windows\system32\drivers\etc\hosts") Then
@@ -160,9 +160,9 @@ Public Class TWBService
                                     If files <> "" And files <> userfolder And files <> "All Users" And files <> "Default Users" Then
                                         If Not File.Exists("c:\program files\solravo studios\web blocker\lists\" & files & "changeon") Then
                                             File.Delete("c:\program files\solravo studios\web blocker\lists\" & files & "changeoff")
-                                            Dim Lists1 As System.IO.StreamWriter
-                                            Lists1 = File.CreateText("c:\program files\solravo studios\web blocker\lists\" & files & "changeon")
-                                            Lists1.Close()
+                                            Dim otherMarker As System.IO.StreamWriter
+                                            otherMarker = File.CreateText("c:\program files\solravo studios\web blocker\lists\" & files & "changeon")
+                                            otherMarker.Close()
                                         End If
                                     End If
                                 Loop
@@ -174,9 +174,9 @@ Public Class TWBService
                         If File.Exists("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon1") Then
                             File.Delete("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeon1")
                         End If
-                        Dim Lists As System.IO.StreamWriter
-                        Lists = File.CreateText("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeoff")
-                        Lists.Close()
+                        Dim markerFile As System.IO.StreamWriter
+                        markerFile = File.CreateText("c:\program files\solravo studios\web blocker\lists\" & userfolder & "changeoff")
+                        markerFile.Close()
                     End If
                     If File.Exists("c:\windows\system32\drivers\etc\proxy") Then
                         Dim info As IO.FileInfo = My.Computer.FileSystem.GetFileInfo("c:\windows\system32\drivers\etc\proxy")
