@@ -92,12 +92,12 @@ Partial Public Class Form2
             End Using
 
             Dim listboxstreamR As New StreamReader("lists\" & "listboxtemp.txt")
-            Dim listboxstreamW1 As String
-            Dim listboxstreamW2 As String
+            Dim blockedSite As String
+            Dim wwwSite As String
             While listboxstreamR.Peek <> -1
-                listboxstreamW1 = listboxstreamR.ReadLine
-                listboxstreamW2 = listboxstreamR.ReadLine
-                ListBox2.Items.Add(listboxstreamW1)
+                blockedSite = listboxstreamR.ReadLine
+                wwwSite = listboxstreamR.ReadLine
+                ListBox2.Items.Add(blockedSite)
             End While
             listboxstreamR.Close()
 

@@ -88,9 +88,9 @@ Partial Public Class Form2
         End If
         Dim str As String
         If ListBox1.SelectedItem <> "" Then
-            Dim filename As String
+            Dim blockedSite As String
             Dim line As String
-            Dim links As String
+            Dim wwwSite As String
             ListBox2.Items.Clear()
             str = ListBox1.SelectedItem
 
@@ -114,9 +114,9 @@ Partial Public Class Form2
                 Dim fs3 As StreamReader = New StreamReader("lists\listboxtemp.txt")
 
                 While fs3.Peek <> -1
-                    filename = fs3.ReadLine()
-                    links = fs3.ReadLine
-                    ListBox2.Items.Add(filename)
+                    blockedSite = fs3.ReadLine()
+                    wwwSite = fs3.ReadLine
+                    ListBox2.Items.Add(blockedSite)
 
                 End While
                 fs3.Close()

@@ -567,16 +567,16 @@ Partial Public Class Form2
             ' This file comes from the refresh at the end of this handler, with prefixes already
             ' stripped, so it reflects the list last loaded into ListBox2.
             fle = File.OpenText("lists\listboxtemp.txt")
-            Dim arrLines(4095) As String
-            Dim arrResp(4095) As String
+            Dim arrSites(4095) As String
+            Dim arrWwwSites(4095) As String
             Dim I As Integer
 
             I = 0
             ' Entries are two lines each and are read as pairs. The arrays hold 4096 pairs, and a
             ' longer file throws IndexOutOfRangeException.
             Do While fle.Peek() <> -1
-                arrLines(I) = fle.ReadLine()
-                arrResp(I) = fle.ReadLine()
+                arrSites(I) = fle.ReadLine()
+                arrWwwSites(I) = fle.ReadLine()
                 I = I + 1
             Loop
 
@@ -596,15 +596,15 @@ Partial Public Class Form2
 
                 index = 0
                 Do While reader.Peek() <> -1
-                    arrLines(index) = reader.ReadLine()
-                    arrResp(index) = reader.ReadLine()
+                    arrSites(index) = reader.ReadLine()
+                    arrWwwSites(index) = reader.ReadLine()
                     ' The whole two-line entry is dropped when its first line matches. Every
                     ' matching entry is dropped, not only the first.
-                    If (arrLines(index) <> ListBox2.SelectedItem) Then
+                    If (arrSites(index) <> ListBox2.SelectedItem) Then
                         ' The 13-character prefix is put back on both lines so the rewritten file
                         ' keeps the format that the refresh below strips.
-                        writer.WriteLine("203.0.113.10 " & arrLines(index))
-                        writer.WriteLine("203.0.113.10 " & arrResp(index))
+                        writer.WriteLine("203.0.113.10 " & arrSites(index))
+                        writer.WriteLine("203.0.113.10 " & arrWwwSites(index))
                     Else
                         yes = True
                     End If
@@ -657,14 +657,14 @@ Partial Public Class Form2
 
         Dim fle2 As StreamReader
         fle2 = New StreamReader("lists\listboxtemp.txt")
-        Dim tmp3 As String
-        Dim tmp4 As String
+        Dim blockedSite As String
+        Dim wwwSite As String
         ' Only the first line of each pair is shown. The second is read so the next pass starts on
         ' a pair boundary.
         Do While fle2.Peek <> -1
-            tmp3 = fle2.ReadLine
-            tmp4 = fle2.ReadLine
-            ListBox2.Items.Add(tmp3)
+            blockedSite = fle2.ReadLine
+            wwwSite = fle2.ReadLine
+            ListBox2.Items.Add(blockedSite)
         Loop
         fle2.Close()
 
