@@ -7,7 +7,7 @@
 # Usage: stubs/windows.sh FOLDER [USER...]   (default USER: the current account)
 set -e
 top=$(cd "$(dirname "$0")/.." && pwd)
-out="$top/002_TheWebBlocker/src/bin/Debug/net48"
+out="$top/TheWebBlocker/bin/Debug/net48"
 [ -f "$out/TheWebBlocker.exe" ] || dotnet build "$top/WebBlocker.slnx" >&2
 folder=${1:?usage: stubs/windows.sh FOLDER [USER...]}
 shift
